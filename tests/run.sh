@@ -7,5 +7,5 @@ cd tests/bin/Debug/net48 || exit 1
 export MONO_IOMAP=all HOME="$(mktemp -d)"
 xvfb-run -a mono xunit.console.exe Tests.dll -parallel none "$@" 2>&1 | tee "$HOME/xunit.out"
 rc=${PIPESTATUS[0]}
-awk -F'[:,] *' '/Tests  Total:/ { print $3-$5-$7-$9 " passed, " $5+$7 " failed, " $9 " skipped" }' "$HOME/xunit.out"
+awk -F'[:,] *' '/Tests  Total:/ { print $2-$4-$6-$8 " passed, " $4+$6 " failed, " $8 " skipped" }' "$HOME/xunit.out"
 exit "$rc"
