@@ -165,6 +165,26 @@ Partial Public NotInheritable Class ThisApplication
 
 #Region "Gestione eventi"
     ''' <summary>
+    ''' Takes the Explorer, the Inspectors and the MAPI namespace that the rest of the add-in uses,
+    ''' then adds the "LegalSystem" toolbar with its three buttons. The inspector button is added
+    ''' by NewInspector.
+    ''' </summary>
+    Private Sub ThisApplication_Startup(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            Me.otl_Explorer = Me.ActiveExplorer
+            Me.otl_AllInspectors = Me.Inspectors
+            Me.otl_NameSpace = Me.GetNamespace("MAPI")
+
+            AggiungiToolbar()
+            AggiungiPulsanteSalvaLegalSystem()
+            AggiungiPulsanteSincronizza()
+            AggiungiPulsanteOpzioni()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Routine : ThisApplication_Startup", "Si è verificato un errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The Explorer reference is dropped before ChiudiConnessione is called.
     ''' </summary>
     Private Sub ThisApplication_Shutdown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shutdown
@@ -390,6 +410,19 @@ Partial Public NotInheritable Class ThisApplication
             frmForm.Dispose()
         Catch ex As Exception
             MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Routine : btnSincronizzaContatti_Click", "Si è verificato un errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The sync options (the LegalSystem category filter and Ripristina) are on frmContatti.
+    ''' </summary>
+    Private Sub btnOpzioni_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles btnOpzioni.Click
+        Try
+            Dim frmForm As New frmContatti
+            frmForm.ShowDialog()
+            frmForm.Dispose()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Routine : btnOpzioni_Click", "Si è verificato un errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 

@@ -305,7 +305,7 @@ Public Class frmMain
 
         ApriConnessione()
 
-        dbConn.ConnectionString = myMelmelorAccess.SqlConnection
+        dbConn.ConnectionString = myMelmelorAccess.ConnectionString
 
         CaricaCombo()
 
@@ -1199,6 +1199,7 @@ Public Class frmMain
                     "[Pub_TeamPortal] [smallint] NULL DEFAULT ((0))," & _
                     "[IsBloccato] [bit] NULL DEFAULT ((0))," & _
                     "[Id_Ute_RespDoc] [bigint] NULL DEFAULT ((0))," & _
+                    "[IsCartellaFascicolo] [bit] NULL," & _
                        "CONSTRAINT [PK_Documenti_" & bMaxVal & "] PRIMARY KEY CLUSTERED ([Id] ASC)" & _
                     "WITH (PAD_INDEX  = OFF, STATISTICS_NORECOMPUTE  = OFF, IGNORE_DUP_KEY = OFF, ALLOW_ROW_LOCKS  = ON, ALLOW_PAGE_LOCKS  = ON) ON [PRIMARY]" & _
                     ") ON [PRIMARY]"

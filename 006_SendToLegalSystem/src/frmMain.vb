@@ -221,7 +221,7 @@ Public Class frmMain
                 .SqlCommand = strCommand
 				.OleDbCommand = strCommand
 
-				myDataTableCollection = .Execute(Nothing, myMelmelorAccess.mySqlConnection)
+				myDataTableCollection = .Execute(Nothing, myMelmelorAccess.ConnectionString)
             End With
 
             myDataTable = myDataTableCollection(0)
