@@ -56,3 +56,28 @@ Public Class XMLPortalTests
         End Try
     End Sub
 End Class
+
+Public Class XMLPortalExportTests
+    Private ReadOnly Portal As String = Path.Combine(Application.StartupPath, "portal")
+
+    Public Sub New()
+        If Directory.Exists(Portal) Then Directory.Delete(Portal, True)
+    End Sub
+
+    <Fact>
+    Public Sub EsportaAziendePublishesTheOfficeUsers()
+        Using db As New Forum32
+            db.Sql("INSERT INTO Utenti (NomeUtente, NomeEsteso, CF, PIva, IsSTUDIO, Pub_TeamPortal, CognomeTP) VALUES ('avv', 'Studio Rossi', 'RSSMRA70A01H501U', '', 1, 1, 'Rossi')")
+            Ui.Run(Sub()
+                       Dim f As New XMLPortal.frmMain
+                       f.Show()
+                       f.cmdA2db.PerformClick()
+                   End Sub)
+            Assert.Empty(Ui.Messages)
+            Dim data As String = Directory.GetFiles(Portal, "A2DB_*.xml").Single(Function(p) Not p.Contains("Guida"))
+            Assert.Contains("<codice_fiscale>RSSMRA70A01H501U</codice_fiscale>", File.ReadAllText(data))
+            Assert.Single(Directory.GetFiles(Portal, "A2DB_Guida_*.xml"))
+            Assert.Equal(4S, db.Sql("SELECT Pub_TeamPortal FROM Utenti WHERE NomeUtente='avv'"))
+        End Using
+    End Sub
+End Class
