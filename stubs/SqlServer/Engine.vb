@@ -14,9 +14,9 @@ Friend Class Engine
     Private ReadOnly Db As SqliteConnection
     Private ReadOnly Sql As TSql
     ''' <summary>SET FMTONLY ON: queries return their columns only and other statements do nothing.</summary>
-    Friend FmtOnly As Boolean
+    Private FmtOnly As Boolean
     ''' <summary>SET NO_BROWSETABLE ON: result sets carry their base tables and key columns.</summary>
-    Friend BrowseInfo As Boolean
+    Private BrowseInfo As Boolean
     ''' <summary>The table named by the last "insert bulk", which the next bulk load fills.</summary>
     Private BulkTable As String
 
@@ -138,7 +138,7 @@ Friend Class Engine
             Next
             Using reader As SqliteDataReader = sqlite.ExecuteReader(If(FmtOnly, CommandBehavior.SchemaOnly, CommandBehavior.Default))
                 If reader.FieldCount = 0 Then Return New Result With {.Count = reader.RecordsAffected, .Command = command}
-                Dim result As New Result With {.Command = &HC1}
+                Dim result As New Result With {.Command = &HC1, .Browse = BrowseInfo}
                 Dim schema As DataTable = reader.GetSchemaTable()
                 While Not FmtOnly AndAlso reader.Read()
                     Dim values(reader.FieldCount - 1) As Object
@@ -176,6 +176,8 @@ Friend Class Engine
         Dim c As New Column With {.Name = reader.GetName(i)}
         Dim declared As String = reader.GetDataTypeName(i).ToLowerInvariant()
         Dim table As String = If(TypeOf schema("BaseTableName") Is String, CStr(schema("BaseTableName")), "")
+        ' SQLite names an unnamed expression by its text; SQL Server leaves it without a name.
+        If table = "" AndAlso Not Regex.IsMatch(c.Name, "^[^\d\W][\w@#$]*$") Then c.Name = ""
         If table <> "" Then
             c.BaseName = CStr(schema("BaseColumnName"))
             c.Nullable = CBool(schema("AllowDBNull"))

@@ -63,7 +63,6 @@ Friend Class Session
             If (header(1) And 1) <> 0 Then Exit Do
         Loop
         data = message.ToArray()
-        If Environment.GetEnvironmentVariable("TDSDEBUG") IsNot Nothing Then Console.Error.WriteLine("IN " & type & " " & BitConverter.ToString(data))
         Return True
     End Function
 
@@ -81,7 +80,6 @@ Friend Class Session
     ''' <summary>Sends a reply as tabular-result packets of the negotiated size.</summary>
     Private Sub Send(reply As TdsWriter)
         Dim data As Byte() = reply.ToArray()
-        If Environment.GetEnvironmentVariable("TDSDEBUG") IsNot Nothing Then Console.Error.WriteLine("OUT " & BitConverter.ToString(data))
         Dim offset As Integer = 0
         Dim packet As Integer = 1
         Do
@@ -112,7 +110,9 @@ Friend Class Session
         Dim catalog As String = login.Unicode(length)
         If catalog = "" Then catalog = "master"
         If Not File.Exists(CatalogFile(catalog)) Then Throw New SqlError(4060, "Cannot open database """ & catalog & """ requested by the login. The login failed.")
-        Engine = New Engine(catalog, CatalogFile(catalog))
+        SyncLock Gate
+            Engine = New Engine(catalog, CatalogFile(catalog))
+        End SyncLock
         reply.EnvChange(1, catalog, "master")
         reply.Token(&HE3, Sub(w)
                               w.U8(7)
@@ -170,7 +170,7 @@ Friend Class Session
         For Each result As Result In results
             If result.Columns IsNot Nothing Then
                 reply.ColumnMetadata(result.Columns)
-                If Engine.BrowseInfo AndAlso result.Tables.Count > 0 Then reply.BrowseInfo(result)
+                If result.Browse AndAlso result.Tables.Count > 0 Then reply.BrowseInfo(result)
                 For Each row As Object() In result.Rows
                     reply.Row(result.Columns, row)
                 Next

@@ -28,6 +28,8 @@ Friend Class Result
     ''' <summary>CurCmd of the DONE token: &amp;HC1 SELECT, &amp;HC3 INSERT, &amp;HC4 DELETE, &amp;HC5 UPDATE.</summary>
     Public Command As Integer
     Public Tables As New List(Of String)
+    ''' <summary>Made under SET NO_BROWSETABLE ON: the reply carries TABNAME and COLINFO.</summary>
+    Public Browse As Boolean
 End Class
 
 ''' <summary>An error that reaches the client as an ERROR token, and there as a SqlException.</summary>
@@ -198,7 +200,7 @@ Friend Class TdsReader
     End Function
 
     Private Shared Function DateFrom3(b As Byte()) As DateTime
-        Return New DateTime(1, 1, 1).AddDays(b(0) Or (b(1) << 8) Or (b(2) << 16))
+        Return New DateTime(1, 1, 1).AddDays(b(0) Or (CInt(b(1)) << 8) Or (CInt(b(2)) << 16))
     End Function
 
     ''' <summary>A partially length-prefixed value: varchar(max), nvarchar(max), varbinary(max).</summary>
@@ -317,7 +319,7 @@ Friend Class TdsWriter
         U16(columns.Count)
         For Each c As Column In columns
             I32(0)
-            U16(If(c.Nullable, 1, 0) Or If(c.Identity, &H10, If(c.Table > 0, &H4, 0)))
+            U16(If(c.Nullable, 1, 0) Or If(c.Identity, &H10, If(c.Table > 0, &H8, 0)))
             Dim fixedType As Integer() = Nothing
             If Fixed.TryGetValue(c.Type, fixedType) Then
                 ' The client reads a NOT NULL column by the fixed-length type, with no length byte.

@@ -19,7 +19,7 @@ INSERT INTO XML_Tracciato VALUES
  ('studio', 3, 'domicilio', 'DomicilioRA', 'VARCHAR', 60);
 INSERT INTO XML_Tracciato_A4Aziende VALUES
  ('ROOT1', 1, 'codice', 'ID_Ana', '', 0), ('ROOT1', 2, 'tipo_anagrafica', 'bp031_tipoanagrafica', '', 0),
- ('ROOT1', 3, 'categoria', 'categoria', '', 0), ('ROOT1', 4, 'cognome', 'Cognome', 'VARCHAR', 80),
+ ('ROOT1', 4, 'cognome', 'Cognome', 'VARCHAR', 80),
  ('ROOT1', 5, 'nome', 'Nome', 'VARCHAR', 40), ('ROOT1', 6, 'codice_fiscale', 'CodiceFiscale', 'VARCHAR', 16),
  ('ROOT1', 7, 'partita_iva', 'PartitaIva', 'VARCHAR', 11), ('ROOT1', 8, 'sesso', 'Sesso', 'VARCHAR', 1),
  ('ROOT2', 1, 'email', 'Email', 'VARCHAR', 80),
