@@ -64,20 +64,122 @@ Public Class XMLPortalExportTests
         If Directory.Exists(Portal) Then Directory.Delete(Portal, True)
     End Sub
 
-    <Fact>
-    Public Sub EsportaAziendePublishesTheOfficeUsers()
+    ''' <summary>Opens XML Portal, runs act on it and closes it.</summary>
+    Private Sub WithPortal(ByVal act As Action(Of XMLPortal.frmMain))
+        Ui.Run(Sub()
+                   Dim f As New XMLPortal.frmMain
+                   f.Show()
+                   act(f)
+               End Sub)
+    End Sub
+
+    Private Function PortalFile(ByVal prefix As String) As String
+        Return File.ReadAllText(Directory.GetFiles(Portal, prefix & "*.xml").Single(Function(p) Not p.ToUpper.Contains("GUIDA")))
+    End Function
+
+    <Theory>
+    <InlineData(1)>
+    <InlineData(0)>
+    Public Sub EsportaAziendePublishesTheOfficeUsers(ByVal edition As Integer)
         Using db As New Forum32
             db.Sql("INSERT INTO Utenti (NomeUtente, NomeEsteso, CF, PIva, IsSTUDIO, Pub_TeamPortal, CognomeTP) VALUES ('avv', 'Studio Rossi', 'RSSMRA70A01H501U', '', 1, 1, 'Rossi')")
-            Ui.Run(Sub()
-                       Dim f As New XMLPortal.frmMain
-                       f.Show()
-                       f.cmdA2db.PerformClick()
-                   End Sub)
+            Registry.SetValue(Forum32.Key & "\Settings", "EDITION", edition.ToString)
+            Registry.SetValue(Forum32.Key & "\Startup", "PathMDB", Path.Combine(db.Folder, "db", "Forum32.db"))
+            WithPortal(Sub(f) f.cmdA2db.PerformClick())
             Assert.Empty(Ui.Messages)
-            Dim data As String = Directory.GetFiles(Portal, "A2DB_*.xml").Single(Function(p) Not p.Contains("Guida"))
-            Assert.Contains("<codice_fiscale>RSSMRA70A01H501U</codice_fiscale>", File.ReadAllText(data))
+            Assert.Contains("<codice_fiscale>RSSMRA70A01H501U</codice_fiscale>", PortalFile("A2DB_"))
             Assert.Single(Directory.GetFiles(Portal, "A2DB_Guida_*.xml"))
             Assert.Equal(4S, db.Sql("SELECT Pub_TeamPortal FROM Utenti WHERE NomeUtente='avv'"))
         End Using
+    End Sub
+
+    <Theory>
+    <InlineData(0, 1, "4PUBBLICATO")>
+    <InlineData(1, 2, "4PUBBLICATO")>
+    <InlineData(2, 3, "0NON INSERITO")>
+    Public Sub EsportaAnagraficheMovesTheOwnersLinksOn(ByVal operation As Integer, ByVal stato As Short, ByVal expected As String)
+        Using db As New Forum32
+            Dim owner As Long = db.Sql("INSERT INTO Utenti (NomeUtente, CF, PIva, IsSTUDIO) VALUES ('avv', 'RSSMRA70A01H501U', '', 1); SELECT IDENT_CURRENT('Utenti')")
+            Dim staff As Long = db.Sql("INSERT INTO Utenti (NomeUtente, NomeEsteso, CF, PIva, IsSTUDIO, bp031_tipoanagrafica) VALUES ('seg', 'Segretaria', 'BNCLRA80A41H501X', '', 0, '3'); SELECT IDENT_CURRENT('Utenti')")
+            Dim client As Long = db.Sql("INSERT INTO Anagrafica (Cognome, CodiceFiscale, IsFisicaGiuridica, Sesso) VALUES ('Verdi Srl', '0123 4567', 0, 'M'); SELECT IDENT_CURRENT('Anagrafica')")
+            db.Sql("INSERT INTO R_AnagraficheProprietari_TP (R_Id_ana, R_Id_Prop, StatoTP) VALUES (@p0, @p1, @p2)", client, owner, stato)
+            db.Sql("INSERT INTO R_UtentiProprietari_TP (R_Id_Ute, R_Id_Prop, StatoTP) VALUES (@p0, @p1, @p2)", staff, owner, stato)
+            WithPortal(Sub(f)
+                           f.cmbTipoCaricamento.SelectedIndex = operation
+                           f.cmdA4Aziende.PerformClick()
+                       End Sub)
+            Dim data As String = PortalFile("A4AZ_")
+            Assert.Contains("<codice_fiscale>01234567</codice_fiscale>", data)
+            Assert.Contains("<sesso>*</sesso>", data)
+            Assert.Contains("<tipo_anagrafica>3</tipo_anagrafica>", data)
+            Assert.Single(Directory.GetFiles(Portal, "A4AZ_Guida_*.xml"))
+            Assert.Equal(expected, db.Sql("SELECT CONVERT(NVARCHAR, StatoTP) + DescrStato FROM R_AnagraficheProprietari_TP"))
+            Assert.Equal(expected, db.Sql("SELECT CONVERT(NVARCHAR, StatoTP) + DescrStato FROM R_UtentiProprietari_TP"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DocumentExportsRefuseWithoutTheirLicence()
+        Using db As New Forum32
+            db.Sql("INSERT INTO CategorieDocumenti (CATEGORIADOC) VALUES ('Atti'); INSERT INTO CategorieDocumenti (CATEGORIADOC) VALUES ('Verbali')")
+            WithPortal(Sub(f)
+                           f.cmbTipoCaricaDoc.SelectedIndex = 3
+                           f.cmdExpDoc.PerformClick()
+                           f.cmbTipoCaricaDoc.SelectedIndex = 0
+                           f.cmdExpDoc.PerformClick()
+                       End Sub)
+            Assert.Equal({"Licenza non impostata", "Licenza non impostata"}, Ui.Messages)
+            Assert.False(Directory.Exists(Portal))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EsportaPraticheSendsCaseReferencesAndDeadlines()
+        Using db As New Forum32
+            Dim contab As Long = db.Sql("INSERT INTO Utenti (NomeUtente, CF, PIva) VALUES ('avv', 'RSSMRA70A01H501U', ''); SELECT IDENT_CURRENT('Utenti')")
+            Dim client As Long = db.Sql("INSERT INTO Anagrafica (Cognome, CodiceFiscale, PartitaIva) VALUES ('Verdi Srl', 'VRDSRL', '0123'); SELECT IDENT_CURRENT('Anagrafica')")
+            Dim pra As Long = db.Sql("INSERT INTO Pratica (Posizione, Oggetto, ID_Cliente, ID_Controparte, ControCognome, ID_Contab, ID_referente, ExportToWeb, DataInizio) VALUES ('2026/7', 'Sfratto', @p0, 1, 'Bianchi', @p1, @p1, 1, GETDATE()); SELECT IDENT_CURRENT('Pratica')", client, contab)
+            db.Sql("INSERT INTO Scadenze (Codice_Pra, idresponsabile, Scadenza, IsUdienza, Data_Start) VALUES (@p0, @p1, 'Udienza', 1, GETDATE())", pra, contab)
+            WithPortal(Sub(f)
+                           f.cmbCaricamentoPrat.SelectedIndex = 0
+                           f.cmdExpPrat.PerformClick()
+                       End Sub)
+            Assert.Empty(Ui.Messages)
+            Assert.Contains("<re_pz>2026/7</re_pz>", PortalFile("FS_"))
+            Assert.Contains("Referente", PortalFile("RIF_"))
+            Assert.Contains("Udienza", PortalFile("DET_"))
+            Assert.Empty(Directory.GetFiles(Path.Combine(Application.StartupPath, "Elaborati", "FASCICOLI")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportsStopWithoutOperationOrProgramPath()
+        Using db As New Forum32
+            WithPortal(Sub(f)
+                           f.cmdA4Aziende.PerformClick()
+                           f.cmdExpPrat.PerformClick()
+                       End Sub)
+            Assert.Equal({"Selezionare il tipo di operazione", "Selezionare il tipo di operazione"}, Ui.Messages)
+            Registry.SetValue(Forum32.Key & "\Startup", "PathExe", "")
+            WithPortal(Sub(f) f.cmdA2db.PerformClick())
+            Assert.Equal({"Legal System non è presente"}, Ui.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFailedExporterLeavesTheStatesAsTheyWere()
+        Dim szMdb As String = Path.Combine(Application.StartupPath, "Dati", "XMLPortal.mdb")
+        Dim shipped As Byte() = File.ReadAllBytes(szMdb)
+        Try
+            Using db As New Forum32, cn As New SqliteConnection("Data Source=" & szMdb)
+                cn.Open()
+                Call New SqliteCommand("UPDATE Settings SET PathExport='/nonexistent/Export2tp.exe'", cn).ExecuteNonQuery()
+                db.Sql("INSERT INTO Utenti (NomeUtente, CF, PIva, IsSTUDIO, Pub_TeamPortal) VALUES ('avv', 'RSSMRA70A01H501U', '', 1, 1)")
+                WithPortal(Sub(f) f.cmdA2db.PerformClick())
+                Assert.Equal(1S, db.Sql("SELECT Pub_TeamPortal FROM Utenti WHERE NomeUtente='avv'"))
+            End Using
+        Finally
+            File.WriteAllBytes(szMdb, shipped)
+        End Try
     End Sub
 End Class
