@@ -32,6 +32,7 @@ Public Class Forum32
         Registry.SetValue(Key & "\Settings", "EDITION", "1")
         Registry.SetValue(Key & "\Startup", "Server", szServer)
         Registry.SetValue(Key & "\Startup", "Security", szSecurity)
+        Registry.SetValue(Key & "\Startup", "FiltraOutlook", "0")
         For Each szName As String In {"PathExe", "PathRicerche", "PathMDB"}
             Directory.CreateDirectory(Path.Combine(Folder, szName))
             Registry.SetValue(Key & "\Startup", szName, Path.Combine(Folder, szName))

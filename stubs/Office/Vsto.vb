@@ -9,10 +9,8 @@ Namespace Microsoft.VisualStudio.Tools.Applications.Runtime
     <AttributeUsage(AttributeTargets.Class)>
     Public NotInheritable Class StartupObjectAttribute
         Inherits Attribute
-        Public ReadOnly Property Index As Integer
 
         Public Sub New(ByVal index As Integer)
-            Me.Index = index
         End Sub
     End Class
 

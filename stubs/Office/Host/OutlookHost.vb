@@ -20,7 +20,7 @@ Friend Module OutlookHost
             Return
         End If
         Application.EnableVisualStyles()
-        Outlook.Application.Open(If(args.Length > 1, args(1), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Outlook")))
+        If args.Length > 1 Then Outlook.Application.Open(args(1))
         Dim outlookApp As New Outlook.Application
         Dim addIn As IStartup = LoadAddIn(args(0), outlookApp)
         Application.Run(New ExplorerWindow(outlookApp))
@@ -158,9 +158,13 @@ Friend Module OutlookHost
             Controls.Add(Row("Oggetto", subject))
             Controls.Add(Row("A", recipients))
             ShowBars(Me, inspector.CommandBars)
-            AddHandler mail.Sent, Sub() BeginInvoke(New MethodInvoker(AddressOf Close))
+            ' A window does not close while a modal dialog is up, so the closing is retried until it does.
+            Dim closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub() Close()
+            AddHandler mail.Sent, Sub() closer.Start()
             AddHandler Activated, Sub() explorer.OutlookApp.Inspectors.Active = inspector
             AddHandler FormClosed, Sub()
+                                       closer.Dispose()
                                        inspector.OnClose()
                                        explorer.ShowFolder()
                                    End Sub
