@@ -235,7 +235,7 @@ Public Class frmMain
                         currentRow.Cells("colCategories").Value = row("Categoria").ToString
                         currentRow.Cells("colTeamPortal").Value = IIf(row("Pub_Teamportal").ToString = "1", True, False)
                         currentRow.Cells("colIdDoc").Value = row("Id").ToString
-                    Else
+                    ElseIf row Is myDataTable.Rows(0) Then
                         currentRow.DefaultCellStyle.BackColor = Color.White
                         currentRow.Cells("colCategories").Value = Nothing
                         currentRow.Cells("colTeamPortal").Value = False
