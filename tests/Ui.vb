@@ -17,6 +17,8 @@ Public Module Ui
         Messages.Clear()
         Dim failure As Exception = Nothing
         Dim t As New Thread(Sub()
+                                ' Gives this thread its message queue first: under Mono, a timer started on a thread without one waits for a window to be activated.
+                                Application.DoEvents()
                                 Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
                                 AddHandler tm.Tick, AddressOf Sweep
                                 tm.Start()
@@ -54,6 +56,7 @@ Public Module Ui
     End Sub
 
     Private Sub Sweep(ByVal sender As Object, ByVal e As EventArgs)
+        Seen.RemoveWhere(Function(f) Not f.Visible) ' a dialog shown again is met again
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Visible OrElse Seen.Contains(f) Then Continue For
             If f.GetType().Name = "MessageBoxForm" Then

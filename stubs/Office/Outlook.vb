@@ -335,8 +335,9 @@ Namespace Microsoft.Office.Interop.Outlook
             ItemFile.Write(Me, Path)
         End Sub
 
-        ''' <summary>Moves the mail to Posta inviata with the user as sender and now as its time.</summary>
+        ''' <summary>Moves the mail to Posta inviata with the user as sender and now as its time. A mail with no recipient is not sent.</summary>
         Public Sub Send()
+            If [To] = "" Then Throw New System.Runtime.InteropServices.COMException("Outlook non riconosce uno o più nomi.")
             If _EntryID <> "" Then File.Delete(Folder.FileOf(_EntryID))
             _SenderName = Environment.UserName
             _ReceivedTime = Now
@@ -346,7 +347,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
     End Class
 
-    ''' <summary>Outlook's "none" for a date is 01/01/4501; text fields that were never set are "".</summary>
+    ''' <summary>Outlook's "none" for a date is 01/01/4501; text fields that were never set are Nothing.</summary>
     Public Class ContactItem
         Friend Folder As MAPIFolder
         Private _EntryID As String
@@ -383,7 +384,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Friend Sub New(ByVal folder As MAPIFolder)
             Me.Folder = folder
-            ItemFile.Blank(Me)
         End Sub
 
         Public ReadOnly Property EntryID() As String
@@ -457,6 +457,7 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim lines As New List(Of String)
             For Each f As FieldInfo In Fields(item)
                 Dim value As Object = f.GetValue(item)
+                If value Is Nothing Then Continue For
                 If TypeOf value Is Date Then value = CDate(value).ToString("o", Globalization.CultureInfo.InvariantCulture)
                 lines.Add(f.Name.TrimStart("_"c) & "=" & value.ToString().Replace("\", "\\").Replace(vbCr, "\r").Replace(vbLf, "\n"))
             Next

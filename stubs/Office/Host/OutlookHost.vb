@@ -56,7 +56,13 @@ Friend Module OutlookHost
                 Dim button As New ToolStripButton(control.Caption) With {.Name = control.Tag, .ToolTipText = control.TooltipText}
                 Dim picture As ImagePicture = TryCast(TryCast(control, CommandBarButton)?.Picture, ImagePicture)
                 If picture IsNot Nothing Then button.Image = picture.Image
-                AddHandler button.Click, Sub() control.Execute()
+                AddHandler button.Click, Sub()
+                                             control.Execute()
+                                             ' Mono leaves the other windows disabled when a modal form disposes itself instead of closing.
+                                             For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                                 f.Enabled = True
+                                             Next
+                                         End Sub
                 strip.Items.Add(button)
             Next
             window.Controls.Add(strip)
@@ -105,8 +111,13 @@ Friend Module OutlookHost
             AddHandler Folders.SelectedIndexChanged, Sub() ShowFolder()
             AddHandler Folders.Click, Sub() ShowFolder()
             AddHandler Items.SelectedIndexChanged, AddressOf Items_SelectedIndexChanged
-            AddHandler outlookApp.Inspectors.NewInspector, Sub(inspector) Call New InspectorWindow(inspector, Me).Show()
+            AddHandler outlookApp.Inspectors.NewInspector, AddressOf Inspectors_NewInspector
+            AddHandler Disposed, Sub() RemoveHandler outlookApp.Inspectors.NewInspector, AddressOf Inspectors_NewInspector
             Folders.SelectedIndex = 0
+        End Sub
+
+        Private Sub Inspectors_NewInspector(ByVal inspector As Outlook.Inspector)
+            Call New InspectorWindow(inspector, Me).Show()
         End Sub
 
         ''' <summary>Lists the chosen folder's items as they are on disk now.</summary>
