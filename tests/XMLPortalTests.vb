@@ -28,7 +28,6 @@ Public Class XMLPortalTests
         Dim szHttp As String = "http://127.0.0.1:8080/www", szExe As String = "/opt/tp/Export2tp.exe"
         Dim shown As New List(Of String)
         Dim szMdb As String = Path.Combine(Application.StartupPath, "Dati", "XMLPortal.mdb")
-        Dim shipped As Byte() = File.ReadAllBytes(szMdb)
         Ui.Run(Sub()
                    Dim f As New XMLPortal.frmMain
                    f.Show()
@@ -52,7 +51,10 @@ Public Class XMLPortalTests
                 Assert.Equal(szHttp & "|" & szExe & "|0", cmd.ExecuteScalar())
             End Using
         Finally
-            File.WriteAllBytes(szMdb, shipped)
+            Using cn As New SqliteConnection("Data Source=" & szMdb)
+                cn.Open()
+                Call New SqliteCommand("UPDATE Settings SET http='http://127.0.0.1/www', PathExport='Export2tp.exe'", cn).ExecuteNonQuery()
+            End Using
         End Try
     End Sub
 End Class
@@ -168,18 +170,15 @@ Public Class XMLPortalExportTests
 
     <Fact>
     Public Sub AFailedExporterLeavesTheStatesAsTheyWere()
-        Dim szMdb As String = Path.Combine(Application.StartupPath, "Dati", "XMLPortal.mdb")
-        Dim shipped As Byte() = File.ReadAllBytes(szMdb)
+        File.WriteAllText(Portal, "") ' the portal can't be reached: the exporter returns 1
         Try
-            Using db As New Forum32, cn As New SqliteConnection("Data Source=" & szMdb)
-                cn.Open()
-                Call New SqliteCommand("UPDATE Settings SET PathExport='/nonexistent/Export2tp.exe'", cn).ExecuteNonQuery()
+            Using db As New Forum32
                 db.Sql("INSERT INTO Utenti (NomeUtente, CF, PIva, IsSTUDIO, Pub_TeamPortal) VALUES ('avv', 'RSSMRA70A01H501U', '', 1, 1)")
                 WithPortal(Sub(f) f.cmdA2db.PerformClick())
                 Assert.Equal(1S, db.Sql("SELECT Pub_TeamPortal FROM Utenti WHERE NomeUtente='avv'"))
             End Using
         Finally
-            File.WriteAllBytes(szMdb, shipped)
+            File.Delete(Portal)
         End Try
     End Sub
 End Class
