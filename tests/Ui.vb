@@ -56,7 +56,6 @@ Public Module Ui
     End Sub
 
     Private Sub Sweep(ByVal sender As Object, ByVal e As EventArgs)
-        Seen.RemoveWhere(Function(f) Not f.Visible) ' a dialog shown again is met again
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Visible OrElse Seen.Contains(f) Then Continue For
             If f.GetType().Name = "MessageBoxForm" Then
@@ -69,6 +68,7 @@ Public Module Ui
                 Dim h = Handlers.FirstOrDefault(Function(p) p.Key.IsInstanceOfType(f))
                 If h.Value Is Nothing Then Continue For
                 Seen.Add(f)
+                AddHandler f.VisibleChanged, Sub() If Not f.Visible Then Seen.Remove(f) ' a dialog shown again is met again
                 Handlers.Remove(h)
                 Dim handle As Action(Of Form) = h.Value
                 f.BeginInvoke(New Action(Sub() handle.Invoke(f)))
