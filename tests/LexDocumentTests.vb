@@ -104,7 +104,7 @@ Public Class LexDocumentTests
                        f.btnInsert.PerformClick()
                    End Sub)
             Assert.Equal(2, Ui.Messages.Count)
-            Assert.EndsWith("Rossi Mario_Pos_12_A_PID_" & id & "_P", Ui.Messages(0))
+            Assert.EndsWith("Rossi Mario_Bianchi Luca_Pos_12_A_PID_" & id & "_P", Ui.Messages(0))
             Assert.Equal("Procedura Riallineamento singola cartella terminata", Ui.Messages(1))
             Dim szNuova As String = Path.Combine(szRoot, szNome)
             Assert.False(Directory.Exists(Path.Combine(szRoot, "Vecchia_PID_" & id & "_P")))

@@ -54,7 +54,7 @@ Public Class SendToTests
                        Assert.Equal(CStr(File.GetLastWriteTime(Path.Combine(Src, "atto.pdf"))), r0.Cells("colLastModified").Value)
                        Assert.Equal({" ", "Atti", "Lettere", "-------------------------", "Crea nuova categoria"}, f.colCategories.Items.Cast(Of String))
                        Assert.Equal(2, f.cmbPosizione.Properties.DataSource.Rows.Count)
-                       Assert.Equal({"12/A", "Alfa Mario"}, {f.cmbPosizione.Text, f.cmbCliente.Text})
+                       Assert.Equal({"12/A", "Alfa Mario", "Beta "}, {f.cmbPosizione.Text, f.cmbCliente.Text, f.cmbControParte.Text})
                        Assert.True(f.btnInsert.Enabled)
                    End Sub)
             Assert.Empty(Ui.Messages)
@@ -82,6 +82,10 @@ Public Class SendToTests
                        Dim r0 As DataGridViewRow = f.dgvFiles.Rows(0), r1 As DataGridViewRow = f.dgvFiles.Rows(1)
                        Assert.Equal({Color.LightGray, Color.White}, {r0.DefaultCellStyle.BackColor, r1.DefaultCellStyle.BackColor})
                        Assert.Equal({"Atti", True}, {r0.Cells("colCategories").Value, r0.Cells("colTeamPortal").Value})
+                       ' Case 2 has no Documenti rows: every row goes back to white and unfiled.
+                       Choose(f.cmbPosizione, "12/A")
+                       Assert.Equal({Color.White, Color.White}, {r0.DefaultCellStyle.BackColor, r1.DefaultCellStyle.BackColor})
+                       Assert.Equal({Nothing, False, Nothing}, {r0.Cells("colCategories").Value, r0.Cells("colTeamPortal").Value, r0.Cells("colIdDoc").Value})
                    End Sub)
             Assert.Empty(Ui.Messages)
         End Using
@@ -107,6 +111,7 @@ Public Class SendToTests
                        Assert.Equal({" ", "Atti", "Lettere", "Perizie", "-------------------------", "Crea nuova categoria"}, f.colCategories.Items.Cast(Of String))
                    End Sub)
             Assert.Empty(Ui.Messages)
+            Assert.Equal(1, db.Sql("SELECT COUNT(*) FROM CategorieDocumenti WHERE CATEGORIADOC = 'Perizie'"))
         End Using
     End Sub
 
@@ -119,9 +124,10 @@ Public Class SendToTests
         Next
         Using db As New Forum32
             Seed(db)
+            ' The case open in the main program, taken as it is.
+            Registry.SetValue(Forum32.Key & "\Shared", "Id_Pratica", "2")
             Ui.Run(Sub()
                        Dim f As frmMain = Start(Path.Combine(Src, "atto.pdf"), Path.Combine(Src, "b", "atto.pdf"), Path.Combine(Src, "c", "atto.pdf"), Path.Combine(Src, "Perizie"))
-                       Choose(f.cmbPosizione, "12/A")
                        f.dgvFiles.Rows(1).Cells("colCategories").Value = "Atti"
                        f.btnInsert.PerformClick()
                        Assert.True(f.IsDisposed)

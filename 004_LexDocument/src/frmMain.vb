@@ -336,6 +336,8 @@ Public Class frmMain
 
                 cmbPosizione.Text = cmbPosizione.Properties.GetDisplayText(ArgRegistryStringa)
 
+                cmbControParte.Text = cmbControParte.Properties.GetDisplayText(ArgRegistryStringa)
+
                 btnInsert.Enabled = True
 
             Else

@@ -1,6 +1,8 @@
+Imports System.Data.SqlClient
 ''' <summary>
-''' Asks the name of a new document category. On OK the name is left in mMain.strNewCategory,
-''' which frmMain adds to the category list.
+''' Asks the name of a new document category. On OK the name is stored in CategorieDocumenti, on
+''' its own connection as InserisciLink does, and left in mMain.strNewCategory, which frmMain adds
+''' to the category list.
 ''' </summary>
 Public Class dgNuovaCategoria
 
@@ -12,6 +14,17 @@ Public Class dgNuovaCategoria
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         mMain.strNewCategory = txtCategoria.Text.Trim
+        Dim odbc_connection As New SqlConnection With {.ConnectionString = myMelmelorAccess.ConnectionString}
+        Dim com As New SqlCommand("INSERT INTO CategorieDocumenti (CATEGORIADOC) VALUES (@CATEGORIADOC)", odbc_connection)
+        Try
+            com.Parameters.AddWithValue("CATEGORIADOC", mMain.strNewCategory)
+            odbc_connection.Open()
+            com.ExecuteNonQuery()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Routine : OK_Button_Click", "Si è verificato un errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        Finally
+            If odbc_connection.State = ConnectionState.Open Then odbc_connection.Close()
+        End Try
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub

@@ -227,19 +227,20 @@ Public Class frmMain
             myDataTable = myDataTableCollection(0)
 
             Dim row As DataRow
+            Dim currentRow As DataGridViewRow
+            For Each currentRow In dgvFiles.Rows
+                currentRow.DefaultCellStyle.BackColor = Color.White
+                currentRow.Cells("colCategories").Value = Nothing
+                currentRow.Cells("colTeamPortal").Value = False
+                currentRow.Cells("colIdDoc").Value = Nothing
+            Next
             For Each row In myDataTable.Rows
-                Dim currentRow As DataGridViewRow
                 For Each currentRow In dgvFiles.Rows
                     If currentRow.Cells("colPath").Value.ToString = row("Posizione").ToString Then
                         currentRow.DefaultCellStyle.BackColor = Color.LightGray
                         currentRow.Cells("colCategories").Value = row("Categoria").ToString
                         currentRow.Cells("colTeamPortal").Value = IIf(row("Pub_Teamportal").ToString = "1", True, False)
                         currentRow.Cells("colIdDoc").Value = row("Id").ToString
-                    ElseIf row Is myDataTable.Rows(0) Then
-                        currentRow.DefaultCellStyle.BackColor = Color.White
-                        currentRow.Cells("colCategories").Value = Nothing
-                        currentRow.Cells("colTeamPortal").Value = False
-                        currentRow.Cells("colIdDoc").Value = Nothing
                     End If
                 Next
             Next
@@ -430,6 +431,7 @@ Public Class frmMain
 				lIdPra = CLng(strIdPra)
 				cmbCliente.Text = cmbCliente.Properties.GetDisplayText(strIdPra)
 				cmbPosizione.Text = cmbPosizione.Properties.GetDisplayText(strIdPra)
+				cmbControParte.Text = cmbControParte.Properties.GetDisplayText(strIdPra)
 				btnInsert.Enabled = True
 			Else
 				btnInsert.Enabled = False
