@@ -25,7 +25,7 @@ Public Class Forum32
         server = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}"" ""{3}""", Path.Combine(bin, "SqlServer.exe"), port, Path.Combine(Folder, "db"), Path.Combine(bin, "Forum32.sql"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         If server.StandardOutput.ReadLine() Is Nothing Then Throw New Exception("SQL Server stand-in did not start")
         Dim szServer As String = "Data Source=127.0.0.1," & port
-        Dim szSecurity As String = ";User ID=sa;Password=x;Persist Security Info=True"
+        Dim szSecurity As String = ";User ID=sa;Password=x;Persist Security Info=True;"
         ConnectionString = szServer & ";Initial Catalog=Forum32" & szSecurity
         Registry.CurrentUser.DeleteSubKeyTree("Software\VB and VBA Program Settings\Forum32", False)
         Registry.SetValue(Key & "\Startup", "Edition", "1")

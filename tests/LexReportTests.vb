@@ -33,11 +33,11 @@ Public Class LexReportTests
         Return x
     End Function
 
-    ''' <summary>A layout file in the report folder, with its data member and parameters.</summary>
+    ''' <summary>A layout file in the report folder, with its data member and parameters ("Name" or "Name=value").</summary>
     Private Shared Sub Layout(db As Forum32, szFile As String, szDataMember As String, ParamArray nomi As String())
         Dim r As New XtraReport With {.DataMember = szDataMember}
         For Each n As String In nomi
-            r.Parameters.Add(New Parameter With {.Name = n, .Value = ""})
+            r.Parameters.Add(New Parameter With {.Name = n.Split("="c)(0), .Value = If(n.Contains("="), n.Split("="c)(1), "")})
         Next
         Directory.CreateDirectory(Path.Combine(db.Folder, "report"))
         r.SaveLayout(Path.Combine(db.Folder, "report", szFile))
@@ -107,6 +107,8 @@ Public Class LexReportTests
                                            d.AcceptButton.PerformClick()
                                        End Sub)
                    act()
+                   Ui.Pump()
+                   Assert.DoesNotContain("Printing", Application.OpenForms.Cast(Of Form).Select(Function(f) f.Text))
                End Sub)
         Return szTitolo
     End Function
@@ -292,8 +294,9 @@ Public Class LexReportTests
     Public Sub StampeAnteprimaFatturaSetsItsFlags()
         Using db As New Forum32
             db.Sql("INSERT INTO Fatture (ID_Pratica) VALUES (1), (1)")
-            Layout(db, "XFATTURA.repx", "Q_Fattura", "DICITURA2008", "INSERISCIDICITURASCONTO", "INTESTATARIO", "MODPAGAMENTO")
-            Dim x As LexReport.XReport = Host(db, "Fattura", {"", "XFATTURA.repx"}, {"", "SELECT * FROM dbo.Fatture"}, {"", "Q_Fattura"}, {"", "DICITURA2008 = 1", "", "INTESTAZIONE = 1", "MODPAGAMENTO = 1"}, {"", "[ID_Fattura] = 2"})
+            Layout(db, "XFATTURA.repx", "Q_Fattura", "DICITURA2008", "INSERISCIDICITURASCONTO", "INTESTATARIO", "MODPAGAMENTO", "IdFatt=2")
+            ' The filter as frmDataMember stores it: ?IdFatt stands for the parameter's value.
+            Dim x As LexReport.XReport = Host(db, "Fattura", {"", "XFATTURA.repx"}, {"", "SELECT * FROM dbo.Fatture"}, {"", "Q_Fattura"}, {"", "DICITURA2008 = 1", "", "INTESTAZIONE = 1", "MODPAGAMENTO = 1"}, {"", "[ID_Fattura] = ?IdFatt"})
             Stampe(x, Sub(f) f.cmdAnteprima.PerformClick(),
                    Sub()
                        Dim f As Form = Anteprime().Single()

@@ -3,7 +3,7 @@
 ''' the command line:
 '''   LexReportExample.exe Job [JobArgument ...] Property=Value Property(i)=Value ...
 ''' e.g. Preview False PathReport=/srv/report/ "Query(0)=SELECT * FROM dbo.Anagrafica"
-'''      NomeDataset(0)=Q_Anagrafica NomeReport(1)=Clienti "Param(0)=Cliente=12" Ambiente=Agenda
+'''      "NomeDataset(0)=Q_Anagrafica" "NomeReport(1)=Clienti" "Param(0)=Cliente=12" Ambiente=Agenda
 ''' An argument without "=" is an argument of the job; the others set properties in the order given.
 ''' </summary>
 Module Main

@@ -26,9 +26,10 @@ Module ModGenerale
         szPathXml = szPathExe & "\XML\"
         szStringConnection = GetSetting("Forum32", "startup", "Server", "")
         szSecurity = GetSetting("Forum32", "startup", "Security", "")
-        ' Server comes first and Security follows the catalog directly, so Security must start
-        ' with ";", as in the other parts.
-        conn2 = New SqlConnection(szStringConnection & ";Initial Catalog=Forum32" & szSecurity)
+        ' The values are joined with no separator, so Server and Security must each end with ";".
+        ' For example, "Data Source=srv;" & "Integrated Security=SSPI;" gives "...SSPI; Initial
+        ' Catalog=Forum32".
+        conn2 = New SqlConnection(szStringConnection & szSecurity & " Initial Catalog=Forum32")
         ' There is no Try here, so a bad or empty setting makes Open throw straight to the caller.
         conn2.Open()
 

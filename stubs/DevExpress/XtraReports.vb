@@ -22,7 +22,8 @@ Namespace DevExpress.XtraReports.UI
         Public Property DataMember As String = ""
         ''' <summary>The schema file the designer lists the tables from when there is no DataSource.</summary>
         Public Property XmlDataPath As String = ""
-        ''' <summary>Row filter in DataColumn expression syntax, e.g. "[Codice_Pra] = 12".</summary>
+        ''' <summary>Row filter in DataColumn expression syntax, e.g. "[Codice_Pra] = 12"; ?Name stands
+        ''' for the value of the parameter Name, e.g. "[Codice_Pra] = ?IdPra".</summary>
         Public Property FilterString As String = ""
         ''' <summary>True lets the user edit the parameter values in the preview.</summary>
         Public Property RequestParameters As Boolean = True
@@ -78,7 +79,15 @@ Namespace DevExpress.XtraReports.UI
         Friend Function Righe() As DataView
             Dim ds As DataSet = Dati()
             Dim t As DataTable = If(ds.Tables.Contains(DataMember), ds.Tables(DataMember), If(ds.Tables.Count > 0, ds.Tables(0), New DataTable))
-            Return New DataView(t, FilterString, "", DataViewRowState.CurrentRows)
+            Dim filtro As String = Text.RegularExpressions.Regex.Replace(FilterString, "\?(\w+)", Function(m) Letterale(Parameters(m.Groups(1).Value).Value))
+            Return New DataView(t, filtro, "", DataViewRowState.CurrentRows)
+        End Function
+
+        ''' <summary>A parameter's value written as a constant of a DataColumn expression.</summary>
+        Private Shared Function Letterale(ByVal v As Object) As String
+            If TypeOf v Is String Then Return "'" & CStr(v).Replace("'", "''") & "'"
+            If TypeOf v Is Date Then Return "#" & CDate(v).ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "#"
+            Return Convert.ToString(v, CultureInfo.InvariantCulture)
         End Function
 
         Private Function Testo(ByVal sep As String) As List(Of String)
@@ -119,7 +128,11 @@ Namespace DevExpress.XtraReports.UI
                                           e.HasMorePages = n < linee.Count
                                       End Sub
             Using d As New Global.System.Windows.Forms.PrintDialog With {.Document = doc}
-                If d.ShowDialog() = DialogResult.OK Then doc.Print()
+                If d.ShowDialog() = DialogResult.OK Then
+                    ' Mono's dialog wraps the controller in its "Printing" status window, which a failed print leaves open.
+                    doc.PrintController = New StandardPrintController
+                    doc.Print()
+                End If
             End Using
         End Sub
 
