@@ -122,6 +122,14 @@ Public Class LegalNotesTests
                        Click(f, f.ViewSelectorRibbonPage1, "ViewSelectorItem1")
                        Click(f, f.ViewNavigatorRibbonPage1, "ViewNavigatorZoomInItem1")
                        Assert.Equal("Day: " & Today.ToString("g") & " - " & Today.AddDays(1).ToString("g") & " (00:15:00)", Header(f))
+                       ' The Timeline at 1-hour cells moves by its ten cells.
+                       Click(f, f.ViewSelectorRibbonPage1, "ViewSelectorItem5")
+                       Click(f, f.ViewNavigatorRibbonPage1, "ViewNavigatorZoomInItem1")
+                       Click(f, f.ViewNavigatorRibbonPage1, "ViewNavigatorForwardItem1")
+                       Click(f, f.ViewNavigatorRibbonPage1, "ViewNavigatorForwardItem1")
+                       Assert.Equal("Timeline: " & Today.AddHours(20).ToString("g") & " - " & Today.AddHours(30).ToString("g") & " (01:00:00)", Header(f))
+                       Click(f, f.ViewNavigatorRibbonPage1, "ViewNavigatorBackwardItem1")
+                       Assert.StartsWith("Timeline: " & Today.AddHours(10).ToString("g"), Header(f))
                    End Sub)
         End Using
     End Sub
@@ -145,6 +153,28 @@ Public Class LegalNotesTests
         End Using
     End Sub
 
+    ''' <summary>The user double-clicks the list's line of a user, or of an appointment by its subject.</summary>
+    Private Shared Sub DoubleClick(ByVal f As frmMain, ByVal szLine As String)
+        Dim lst As ListBox = f.SchedulerControl1.Controls("lstAppointments")
+        Dim r As Drawing.Rectangle = lst.GetItemRectangle(lst.Items.Cast(Of String).ToList().FindIndex(Function(l) l = szLine OrElse l.EndsWith("  " & szLine)))
+        GetType(Control).GetMethod("OnMouseDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lst, {New MouseEventArgs(MouseButtons.Left, 2, r.X + 2, r.Y + 2, 0)})
+        Ui.Pump()
+    End Sub
+
+    ''' <summary>Fills the appointment form that the next double-click opens and presses OK; start and end only when given.</summary>
+    Private Shared Sub Form(ByVal szSubject As String, Optional ByVal start As Date? = Nothing, Optional ByVal seen As List(Of Date) = Nothing)
+        Ui.OnShown(Of DevExpress.XtraScheduler.UI.AppointmentForm)(Sub(d)
+                                              Dim dtpStart As DateTimePicker = d.Controls("dtpStart"), dtpEnd As DateTimePicker = d.Controls("dtpEnd")
+                                              If seen IsNot Nothing Then seen.Add(dtpStart.Value)
+                                              d.Controls("txtSubject").Text = szSubject
+                                              If start.HasValue Then
+                                                  dtpStart.Value = start.Value
+                                                  dtpEnd.Value = start.Value.AddHours(1)
+                                              End If
+                                              d.AcceptButton.PerformClick()
+                                          End Sub)
+    End Sub
+
     <Fact>
     Public Sub EditsReachAllarmiAndANewAlarmGetsItsId()
         Using db As New Forum32
@@ -152,23 +182,27 @@ Public Class LegalNotesTests
             Dim kept As Integer = Alarm(db, avv, "Udienza", Today.AddHours(10))
             Dim gone As Integer = Alarm(db, avv, "Da togliere", Today.AddHours(11))
             Dim newId As Object = Nothing
+            Dim seen As New List(Of Date)
             Ui.Run(Sub()
                        Dim f As frmMain = Open()
-                       Apt(f, "Udienza").Subject = "Udienza rinviata"
-                       Dim a As Appointment = f.SchedulerStorage1.CreateAppointment()
-                       a.Subject = "Nuovo appuntamento"
-                       a.Start = Today.AddHours(15)
-                       a.End = Today.AddHours(16)
-                       a.ResourceId = avv
-                       f.SchedulerStorage1.Appointments.Add(a)
-                       newId = CType(a.GetRow(f.SchedulerStorage1), DataRowView)("ID_Allarme")
-                       a.Location = "Tribunale"
-                       f.SchedulerStorage1.Appointments.Remove(Apt(f, "Da togliere"))
+                       Form("Udienza rinviata", Today.AddHours(12))
+                       DoubleClick(f, "Udienza")
+                       ' A double-click on the user's line adds an appointment for that user, from the view's start.
+                       Form("Nuovo appuntamento", Today.AddHours(15), seen)
+                       DoubleClick(f, "avv")
+                       newId = CType(Apt(f, "Nuovo appuntamento").GetRow(f.SchedulerStorage1), DataRowView)("ID_Allarme")
+                       Form("Nuovo appuntamento in Tribunale")
+                       DoubleClick(f, "Nuovo appuntamento")
+                       Dim lst As ListBox = f.SchedulerControl1.Controls("lstAppointments")
+                       lst.SelectedIndex = Shown(f).ToList().IndexOf("- Da togliere")
+                       GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lst, {New KeyEventArgs(Keys.Delete)})
+                       Ui.Pump()
+                       Assert.Equal({"SUPERVISORE", "avv", "- Udienza rinviata", "- Nuovo appuntamento in Tribunale"}, Shown(f))
                    End Sub)
             Assert.Empty(Ui.Messages)
-            Assert.Equal("Udienza rinviata", db.Sql("SELECT Oggetto FROM Allarmi WHERE ID_Allarme=@p0", kept))
-            Assert.Equal(db.Sql("SELECT ID_Allarme FROM Allarmi WHERE Oggetto='Nuovo appuntamento'"), newId)
-            Assert.Equal("Tribunale", db.Sql("SELECT Location FROM Allarmi WHERE ID_Allarme=@p0", newId))
+            Assert.Equal({Today}, seen)
+            Assert.Equal({"Udienza rinviata", Today.AddHours(12), Today.AddHours(13)}, db.Rows("SELECT Oggetto, StartTime, EndTime FROM Allarmi WHERE ID_Allarme=@p0", kept)(0).ItemArray)
+            Assert.Equal({newId, Today.AddHours(15), avv}, db.Rows("SELECT ID_Allarme, StartTime, R_IDUtente FROM Allarmi WHERE Oggetto='Nuovo appuntamento in Tribunale'")(0).ItemArray)
             Assert.Equal(0, db.Sql("SELECT COUNT(*) FROM Allarmi WHERE ID_Allarme=@p0", gone))
         End Using
     End Sub

@@ -2,8 +2,10 @@
 ' navigator, the ribbon view selector and navigator, the resources combo and the scheduler report)
 ' and for XtraEditors' PanelControl, which no registry serves. Called members only (LegalNotes,
 ' 001), no calendar renderer: the control lists, as lines of text, the appointments of its visible
-' interval, grouped by resource. The storage reads and writes the bound rows through its Mappings;
-' Appointment's setters and Appointments.Add/Remove stand in for the user's edits and raise
+' interval, grouped by resource. The storage reads and writes the bound rows through its Mappings.
+' The user edits in the list: a double-click on an appointment opens AppointmentForm (subject,
+' start, end), on a user's line adds one through the same form, and the Delete key removes the
+' selected one; these go through Appointment's setters and Appointments.Add/Remove, which raise
 ' AppointmentsChanged/Inserted/Deleted. A reminder is kept in the ReminderInfo field as
 ' <Reminder TimeBeforeStart="d.hh:mm:ss"/>; a timer raises ReminderAlert once for each reminder
 ' whose time (start minus TimeBeforeStart) has come, counted again after each reload.
@@ -477,6 +479,7 @@ Namespace DevExpress.XtraScheduler
 
         ''' <summary>The interval shown around the day start: its first day (Monday for weeks) and the moment after it.</summary>
         Friend Function Interval(ByVal start As Date) As Date()
+            If Type <> SchedulerViewType.Timeline Then start = start.Date
             Dim monday As Date = start.AddDays(-((start.DayOfWeek + 6) Mod 7))
             Select Case Type
                 Case SchedulerViewType.Day : Return New Date() {start, start.AddDays(1)}
@@ -521,10 +524,14 @@ Namespace DevExpress.XtraScheduler
         Private mPending As Boolean
         Private ReadOnly lblHeader As New Label With {.Dock = DockStyle.Top, .Name = "lblHeader"}
         Private ReadOnly lstAppointments As New ListBox With {.Dock = DockStyle.Fill, .IntegralHeight = False, .Name = "lstAppointments"}
+        ''' <summary>What each listed line is: a Resource or an Appointment.</summary>
+        Private ReadOnly mShown As New List(Of Object)
 
         Public Sub New()
             Controls.Add(lstAppointments)
             Controls.Add(lblHeader)
+            AddHandler lstAppointments.MouseDoubleClick, AddressOf List_MouseDoubleClick
+            AddHandler lstAppointments.KeyDown, AddressOf List_KeyDown
         End Sub
 
         Public Property Storage As SchedulerStorage
@@ -539,13 +546,13 @@ Namespace DevExpress.XtraScheduler
             End Set
         End Property
 
-        ''' <summary>The first day shown.</summary>
+        ''' <summary>The first day shown; in the Timeline, the first moment.</summary>
         Public Property Start As Date
             Get
                 Return mStart
             End Get
             Set(ByVal value As Date)
-                mStart = value.Date
+                mStart = If(mViewType = SchedulerViewType.Timeline, value, value.Date)
                 ShowAgain()
             End Set
         End Property
@@ -630,9 +637,13 @@ Namespace DevExpress.XtraScheduler
                 If(v.Scales.Length > 0, " (" & v.Scales(v.ScaleIndex).ToString() & ")", "")
         End Function
 
-        ''' <summary>The lines listed: the visible appointments by start, under their resource when grouped by resource.</summary>
-        Friend Function Lines() As List(Of String)
+        ''' <summary>The lines listed: the visible appointments by start, under their resource when grouped by resource. shown, when given, gets what each line is.</summary>
+        Friend Function Lines(Optional ByVal shown As List(Of Object) = Nothing) As List(Of String)
             Dim result As New List(Of String)
+            Dim Add = Sub(text As String, item As Object)
+                          result.Add(text)
+                          If shown IsNot Nothing Then shown.Add(item)
+                      End Sub
             If mStorage Is Nothing Then Return result
             Dim iv As Date() = ActiveView.Interval(mStart)
             Dim apts As New List(Of Appointment)
@@ -645,14 +656,14 @@ Namespace DevExpress.XtraScheduler
             If mResourceId IsNot Nothing Then resources = resources.FindAll(Function(r) Object.Equals(r.Id, mResourceId))
             If mGroupType = SchedulerGroupType.None OrElse resources.Count = 0 Then
                 For Each a As Appointment In apts
-                    If mResourceId Is Nothing OrElse a.ResourceId Is Nothing OrElse Object.Equals(a.ResourceId, mResourceId) Then result.Add(Line(a))
+                    If mResourceId Is Nothing OrElse a.ResourceId Is Nothing OrElse Object.Equals(a.ResourceId, mResourceId) Then Add(Line(a), a)
                 Next
                 Return result
             End If
             For Each r As Resource In resources
-                result.Add(r.Caption)
+                Add(r.Caption, r)
                 For Each a As Appointment In apts
-                    If a.ResourceId Is Nothing OrElse Object.Equals(a.ResourceId, r.Id) Then result.Add("    " & Line(a))
+                    If a.ResourceId Is Nothing OrElse Object.Equals(a.ResourceId, r.Id) Then Add("    " & Line(a), a)
                 Next
             Next
             Return result
@@ -667,9 +678,35 @@ Namespace DevExpress.XtraScheduler
             lblHeader.Text = Header()
             lstAppointments.BeginUpdate()
             lstAppointments.Items.Clear()
-            lstAppointments.Items.AddRange(Lines().ToArray())
+            mShown.Clear()
+            lstAppointments.Items.AddRange(Lines(mShown).ToArray())
             lstAppointments.EndUpdate()
             RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+
+        ''' <summary>Edits the appointment double-clicked, or adds one, starting at the view's start, for the user whose line it is.</summary>
+        Private Sub List_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs)
+            Dim i As Integer = lstAppointments.IndexFromPoint(e.Location)
+            If i < 0 OrElse i >= mShown.Count Then Return
+            Dim apt As Appointment = TryCast(mShown(i), Appointment)
+            Dim start As Date = ActiveView.Interval(mStart)(0)
+            Using f As New UI.AppointmentForm(If(apt Is Nothing, "", apt.Subject), If(apt Is Nothing, start, apt.Start), If(apt Is Nothing, start.AddHours(1), apt.End))
+                If f.ShowDialog(FindForm()) <> DialogResult.OK Then Return
+                If apt Is Nothing Then
+                    apt = mStorage.CreateAppointment()
+                    apt.ResourceId = CType(mShown(i), Resource).Id
+                End If
+                apt.Subject = f.Controls("txtSubject").Text
+                apt.Start = CType(f.Controls("dtpStart"), DateTimePicker).Value
+                apt.End = CType(f.Controls("dtpEnd"), DateTimePicker).Value
+                If TypeOf mShown(i) Is Resource Then mStorage.Appointments.Add(apt)
+            End Using
+        End Sub
+
+        ''' <summary>The Delete key removes the selected appointment.</summary>
+        Private Sub List_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+            Dim i As Integer = lstAppointments.SelectedIndex
+            If e.KeyCode = Keys.Delete AndAlso i >= 0 AndAlso i < mShown.Count AndAlso TypeOf mShown(i) Is Appointment Then mStorage.Appointments.Remove(CType(mShown(i), Appointment))
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -699,12 +736,12 @@ Namespace DevExpress.XtraScheduler
         End Property
 
         Private Sub Scheduler_Changed(ByVal sender As Object, ByVal e As EventArgs)
-            If SelectionStart <> mScheduler.Start Then SetDate(mScheduler.Start)
+            If SelectionStart <> mScheduler.Start.Date Then SetDate(mScheduler.Start.Date)
         End Sub
 
         Protected Overrides Sub OnDateChanged(ByVal drevent As DateRangeEventArgs)
             MyBase.OnDateChanged(drevent)
-            If mScheduler IsNot Nothing AndAlso mScheduler.Start <> drevent.Start.Date Then mScheduler.Start = drevent.Start
+            If mScheduler IsNot Nothing AndAlso mScheduler.Start.Date <> drevent.Start.Date Then mScheduler.Start = drevent.Start
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -717,6 +754,31 @@ Namespace DevExpress.XtraScheduler
 End Namespace
 
 Namespace DevExpress.XtraScheduler.UI
+
+    ''' <summary>The form a double-click in the scheduler opens: subject, start and end, with OK and Annulla.</summary>
+    Public Class AppointmentForm
+        Inherits Form
+
+        Friend Sub New(ByVal subject As String, ByVal start As Date, ByVal [end] As Date)
+            Dim fmt As String = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern & " " & CultureInfo.CurrentCulture.DateTimeFormat.ShortTimePattern
+            Text = "Appuntamento"
+            ClientSize = New Size(320, 140)
+            FormBorderStyle = FormBorderStyle.FixedDialog
+            StartPosition = FormStartPosition.CenterParent
+            Dim y As Integer = 12
+            For Each c As Control In New Control() {New TextBox With {.Name = "txtSubject", .Text = subject},
+                                                    New DateTimePicker With {.Name = "dtpStart", .Format = DateTimePickerFormat.Custom, .CustomFormat = fmt, .Value = start},
+                                                    New DateTimePicker With {.Name = "dtpEnd", .Format = DateTimePickerFormat.Custom, .CustomFormat = fmt, .Value = [end]}}
+                Controls.Add(New Label With {.Text = {"Oggetto", "Inizio", "Fine"}(Controls.Count \ 2), .Location = New Point(12, y + 3), .AutoSize = True})
+                c.SetBounds(80, y, 228, 20)
+                Controls.Add(c)
+                y += 30
+            Next
+            AcceptButton = New Button With {.Name = "OK", .Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(152, y)}
+            CancelButton = New Button With {.Name = "Annulla", .Text = "Annulla", .DialogResult = DialogResult.Cancel, .Location = New Point(233, y)}
+            Controls.AddRange(New Control() {CType(AcceptButton, Button), CType(CancelButton, Button)})
+        End Sub
+    End Class
 
     ''' <summary>A ribbon item that acts on the scheduler its ribbon's view selector or navigator connects.</summary>
     Public MustInherit Class SchedulerBarItem
