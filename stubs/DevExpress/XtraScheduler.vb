@@ -689,17 +689,18 @@ Namespace DevExpress.XtraScheduler
             Dim i As Integer = lstAppointments.IndexFromPoint(e.Location)
             If i < 0 OrElse i >= mShown.Count Then Return
             Dim apt As Appointment = TryCast(mShown(i), Appointment)
+            Dim bNew As Boolean = apt Is Nothing
             Dim start As Date = ActiveView.Interval(mStart)(0)
-            Using f As New UI.AppointmentForm(If(apt Is Nothing, "", apt.Subject), If(apt Is Nothing, start, apt.Start), If(apt Is Nothing, start.AddHours(1), apt.End))
+            Using f As New UI.AppointmentForm(If(bNew, "", apt.Subject), If(bNew, start, apt.Start), If(bNew, start.AddHours(1), apt.End))
                 If f.ShowDialog(FindForm()) <> DialogResult.OK Then Return
-                If apt Is Nothing Then
+                If bNew Then
                     apt = mStorage.CreateAppointment()
                     apt.ResourceId = CType(mShown(i), Resource).Id
                 End If
                 apt.Subject = f.Controls("txtSubject").Text
                 apt.Start = CType(f.Controls("dtpStart"), DateTimePicker).Value
                 apt.End = CType(f.Controls("dtpEnd"), DateTimePicker).Value
-                If TypeOf mShown(i) Is Resource Then mStorage.Appointments.Add(apt)
+                If bNew Then mStorage.Appointments.Add(apt)
             End Using
         End Sub
 
