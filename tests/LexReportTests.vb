@@ -141,6 +141,31 @@ Public Class LexReportTests
     End Sub
 
     <Fact>
+    Public Sub PreviewAppliesTheParameterValueTheUserEnters()
+        Using db As New Forum32
+            db.Sql("INSERT INTO Anagrafica (Cognome, CittaRes) VALUES ('Rossi', 'Milano'), ('Verdi', 'Torino'), ('Bianchi', 'Roma')")
+            Dim r As New XtraReport With {.DataMember = "Q_Anagrafica", .FilterString = "[CittaRes] = ?Citta"}
+            r.Parameters.Add(New Parameter With {.Name = "Citta", .Value = "Roma"})
+            Directory.CreateDirectory(Path.Combine(db.Folder, "report"))
+            r.SaveLayout(Path.Combine(db.Folder, "report", "Clienti.repx"))
+            Dim x As LexReport.XReport = Host(db, "", {"", "Clienti"}, {"SELECT * FROM dbo.Anagrafica"}, {"Q_Anagrafica"})
+            Ui.Run(Sub()
+                       x.Preview(False)
+                       Dim f As Form = Anteprime().Single()
+                       Assert.Equal("Bianchi", Righe(f, "Cognome"))
+                       ' As the user types into the Value cell and presses Enter.
+                       Dim g As DataGridView = f.Controls("Parametri")
+                       g.CurrentCell = g.Rows(0).Cells("Value")
+                       g.BeginEdit(True)
+                       g.EditingControl.Text = "Torino"
+                       g.EndEdit()
+                       Assert.Equal("Verdi", Righe(f, "Cognome"))
+                   End Sub)
+            Assert.Empty(Ui.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StampaWritesTheSchemaAndOpensThePrintDialog()
         Using db As New Forum32
             Dim x As LexReport.XReport = Cliente(db)

@@ -26,11 +26,10 @@ Module Main
                 End If
             Next
             CallByName(x, args(0), CallType.Method, jobArgs.ToArray())
-            ' Previews and designers are not modal: keep their messages going until they close.
-            Do While Application.OpenForms.Count > 0
-                Application.DoEvents()
-                Threading.Thread.Sleep(50)
-            Loop
+            ' Previews and designers are not modal: keep their messages going until they close, through
+            ' Application.Run, whose loop (unlike DoEvents) hands Enter and Tab to the grids and dialogs.
+            AddHandler Application.Idle, Sub() If Application.OpenForms.Count = 0 Then Application.ExitThread()
+            Application.Run()
         Catch ex As Exception
             Console.Error.WriteLine(ex.Message)
             Environment.Exit(1)

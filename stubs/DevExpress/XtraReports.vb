@@ -103,6 +103,7 @@ Namespace DevExpress.XtraReports.UI
         Public Sub ShowPreview()
             Dim grdRighe As New DataGridView With {.Name = "Righe", .Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .DataSource = Righe()}
             Dim grdParametri As New DataGridView With {.Name = "Parametri", .Dock = DockStyle.Top, .ReadOnly = Not RequestParameters, .AllowUserToAddRows = False, .DataSource = Parameters}
+            AddHandler grdParametri.CellValueChanged, Sub() grdRighe.DataSource = Righe()
             frmPreview = New Form With {.Text = "Anteprima", .Width = 800, .Height = 500}
             frmPreview.Controls.Add(grdRighe)
             frmPreview.Controls.Add(grdParametri)
