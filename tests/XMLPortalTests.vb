@@ -75,23 +75,50 @@ Public Class XMLPortalExportTests
                End Sub)
     End Sub
 
-    Private Function PortalFile(ByVal prefix As String) As String
-        Return File.ReadAllText(Directory.GetFiles(Portal, prefix & "*.xml").Single(Function(p) Not p.ToUpper.Contains("GUIDA")))
+    Private Function PortalFile(ByVal prefix As String, Optional ByVal folder As String = Nothing) As String
+        Return File.ReadAllText(Directory.GetFiles(If(folder, Portal), prefix & "*.xml").Single(Function(p) Not p.ToUpper.Contains("GUIDA")))
     End Function
 
+    ''' <summary>Names the exporter in XML Portal's settings (Settings.PathExport).</summary>
+    Private Sub SetExporter(ByVal szExe As String)
+        Using cn As New SqliteConnection("Data Source=" & Path.Combine(Application.StartupPath, "Dati", "XMLPortal.mdb"))
+            cn.Open()
+            Dim cmd As New SqliteCommand("UPDATE Settings SET PathExport=@p0", cn)
+            cmd.Parameters.AddWithValue("@p0", szExe)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
     <Theory>
-    <InlineData(1)>
-    <InlineData(0)>
-    Public Sub EsportaAziendePublishesTheOfficeUsers(ByVal edition As Integer)
+    <InlineData(1, "")>
+    <InlineData(0, "")>
+    <InlineData(1, "Team Portal")>
+    Public Sub EsportaAziendePublishesTheOfficeUsers(ByVal edition As Integer, ByVal exporterFolder As String)
         Using db As New Forum32
             db.Sql("INSERT INTO Utenti (NomeUtente, NomeEsteso, CF, PIva, IsSTUDIO, Pub_TeamPortal, CognomeTP) VALUES ('avv', 'Studio Rossi', 'RSSMRA70A01H501U', '', 1, 1, 'Rossi')")
+            db.Sql("INSERT INTO Utenti (NomeUtente, CF, PIva, IsSTUDIO, Pub_TeamPortal) VALUES ('seg', 'BNCLRA80A41H501X', '', 0, 1)")
             Registry.SetValue(Forum32.Key & "\Settings", "EDITION", edition.ToString)
             Registry.SetValue(Forum32.Key & "\Startup", "PathMDB", Path.Combine(db.Folder, "db", "Forum32.db"))
-            WithPortal(Sub(f) f.cmdA2db.PerformClick())
+            Dim szPortal As String = Portal
+            If exporterFolder <> "" Then ' the exporter installed in a folder whose name holds a space
+                Dim szBin As String = Path.Combine(db.Folder, exporterFolder)
+                Directory.CreateDirectory(szBin)
+                For Each szFile As String In {"Export2tp.exe", "Export2tp.exe.config"}
+                    File.Copy(Path.Combine(Application.StartupPath, szFile), Path.Combine(szBin, szFile))
+                Next
+                SetExporter(Path.Combine(szBin, "Export2tp.exe"))
+                szPortal = Path.Combine(szBin, "portal")
+            End If
+            Try
+                WithPortal(Sub(f) f.cmdA2db.PerformClick())
+            Finally
+                SetExporter("Export2tp.exe")
+            End Try
             Assert.Empty(Ui.Messages)
-            Assert.Contains("<codice_fiscale>RSSMRA70A01H501U</codice_fiscale>", PortalFile("A2DB_"))
-            Assert.Single(Directory.GetFiles(Portal, "A2DB_Guida_*.xml"))
+            Assert.Contains("<codice_fiscale>RSSMRA70A01H501U</codice_fiscale>", PortalFile("A2DB_", szPortal))
+            Assert.Single(Directory.GetFiles(szPortal, "A2DB_Guida_*.xml"))
             Assert.Equal(4S, db.Sql("SELECT Pub_TeamPortal FROM Utenti WHERE NomeUtente='avv'"))
+            Assert.Equal(1S, db.Sql("SELECT Pub_TeamPortal FROM Utenti WHERE NomeUtente='seg'"))
         End Using
     End Sub
 

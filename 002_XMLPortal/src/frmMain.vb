@@ -261,11 +261,11 @@ Public Class frmMain
             ' leaves them at 1, so the next export picks them up again.
             If LOADRESULT() = "0" Then
                 If EDITION = 1 Then
-                    szSQL = "UPDATE Utenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=1 AND (CF<>'' OR PIva<>'')"
+                    szSQL = "UPDATE Utenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=1 AND (CF<>'' OR PIva<>'') AND IsSTUDIO='true'"
                     Dim cmd2 As New SqlCommand(szSQL, cnGlobalSQL)
                     Dim nRighe As Integer = cmd2.ExecuteNonQuery()
                 Else
-                    szSQL = "UPDATE Utenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=1 AND (CF<>'' OR PIva<>'')"
+                    szSQL = "UPDATE Utenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=1 AND (CF<>'' OR PIva<>'') AND IsSTUDIO=true"
                     Dim cmd2 As New OleDbCommand(szSQL, cnGlobal)
                     Dim nRighe As Integer = cmd2.ExecuteNonQuery()
 
@@ -304,21 +304,21 @@ Public Class frmMain
                 ' Callers pass the Settings http value first, then two file paths whose meaning
                 ' depends on the export, then the log file and the error file. The last two slots
                 ' are left empty by every caller.
-                szCommand = szPath & CreaParametro(szArgs1) & CreaParametro(szArgs2) & CreaParametro(szArgs3) & _
+                szCommand = Chr(34) & szPath & Chr(34) & CreaParametro(szArgs1) & CreaParametro(szArgs2) & CreaParametro(szArgs3) & _
                   CreaParametro(szArgs4) & CreaParametro(szArgs5) & CreaParametro(szArgs6) & CreaParametro(szArgs7)
                 ' The batch deletes err.txt and then appends the exporter's exit code, so after
                 ' each run the file holds one line such as "0 ". LOADRESULT trims that to "0". The
                 ' closing "pause" keeps the console open until a key is pressed, and WaitForExit
                 ' holds this form until then.
-                System.IO.File.WriteAllText(szPathElaborazioni + "export.bat", "@echo off" & ControlChars.NewLine & "if exist " & szPathElaborazioni & "err.txt del " & szPathElaborazioni + "err.txt" & ControlChars.NewLine & szCommand & ControlChars.NewLine & " echo %ERRORLEVEL% " & ControlChars.NewLine + "echo %errorlevel% >> " & szPathElaborazioni & "err.txt" + ControlChars.NewLine + "pause ")
+                System.IO.File.WriteAllText(szPathElaborazioni + "export.bat", "@echo off" & ControlChars.NewLine & "if exist" & CreaParametro(szPathElaborazioni & "err.txt") & " del" & CreaParametro(szPathElaborazioni + "err.txt") & ControlChars.NewLine & szCommand & ControlChars.NewLine & " echo %ERRORLEVEL% " & ControlChars.NewLine + "echo %errorlevel% >>" & CreaParametro(szPathElaborazioni & "err.txt") + ControlChars.NewLine + "pause ")
             Else
                 Dim szCommand As String
                 ' In multiple mode szArgs2 is ignored and the fixed text MODE:MULTIPLO takes its
                 ' place.
-                szCommand = szPath & CreaParametro(szArgs1) & "MODE:MULTIPLO" & _
+                szCommand = Chr(34) & szPath & Chr(34) & CreaParametro(szArgs1) & "MODE:MULTIPLO" & _
                    CreaParametro(szArgs3) & CreaParametro(szArgs4) & CreaParametro(szArgs5) & _
                    CreaParametro(szArgs6) & CreaParametro(szArgs7)
-                System.IO.File.WriteAllText(szPathElaborazioni + "export.bat", "@echo off" & ControlChars.NewLine & "if exist " & szPathElaborazioni & "err.txt del " & szPathElaborazioni + "err.txt" & ControlChars.NewLine & szCommand & ControlChars.NewLine & " echo %ERRORLEVEL% " & ControlChars.NewLine + "echo %errorlevel% >> " & szPathElaborazioni & "err.txt" + ControlChars.NewLine + "pause ")
+                System.IO.File.WriteAllText(szPathElaborazioni + "export.bat", "@echo off" & ControlChars.NewLine & "if exist" & CreaParametro(szPathElaborazioni & "err.txt") & " del" & CreaParametro(szPathElaborazioni + "err.txt") & ControlChars.NewLine & szCommand & ControlChars.NewLine & " echo %ERRORLEVEL% " & ControlChars.NewLine + "echo %errorlevel% >>" & CreaParametro(szPathElaborazioni & "err.txt") + ControlChars.NewLine + "pause ")
             End If
 
             sp.StartInfo = New System.Diagnostics.ProcessStartInfo(szPathElaborazioni + "export.bat")
