@@ -128,22 +128,29 @@ Public Class XMLPortalExportTests
     <InlineData(2, 3, "0NON INSERITO")>
     Public Sub EsportaAnagraficheMovesTheOwnersLinksOn(ByVal operation As Integer, ByVal stato As Short, ByVal expected As String)
         Using db As New Forum32
+            Dim partner As Long = db.Sql("INSERT INTO Utenti (NomeUtente, CF, PIva, IsSTUDIO) VALUES ('soc', 'VRDGNN75B02H501Z', '', 1); SELECT IDENT_CURRENT('Utenti')")
             Dim owner As Long = db.Sql("INSERT INTO Utenti (NomeUtente, CF, PIva, IsSTUDIO) VALUES ('avv', 'RSSMRA70A01H501U', '', 1); SELECT IDENT_CURRENT('Utenti')")
             Dim staff As Long = db.Sql("INSERT INTO Utenti (NomeUtente, NomeEsteso, CF, PIva, IsSTUDIO, bp031_tipoanagrafica) VALUES ('seg', 'Segretaria', 'BNCLRA80A41H501X', '', 0, '3'); SELECT IDENT_CURRENT('Utenti')")
             Dim client As Long = db.Sql("INSERT INTO Anagrafica (Cognome, CodiceFiscale, IsFisicaGiuridica, Sesso) VALUES ('Verdi Srl', '0123 4567', 0, 'M'); SELECT IDENT_CURRENT('Anagrafica')")
             db.Sql("INSERT INTO R_AnagraficheProprietari_TP (R_Id_ana, R_Id_Prop, StatoTP) VALUES (@p0, @p1, @p2)", client, owner, stato)
             db.Sql("INSERT INTO R_UtentiProprietari_TP (R_Id_Ute, R_Id_Prop, StatoTP) VALUES (@p0, @p1, @p2)", staff, owner, stato)
+            ' The partner's client, exported first; avv's own records must still reach the portal after it.
+            Dim other As Long = db.Sql("INSERT INTO Anagrafica (Cognome, CodiceFiscale, IsFisicaGiuridica) VALUES ('Neri', 'NREPLA60C03H501W', 1); SELECT IDENT_CURRENT('Anagrafica')")
+            db.Sql("INSERT INTO R_AnagraficheProprietari_TP (R_Id_ana, R_Id_Prop, StatoTP) VALUES (@p0, @p1, @p2)", other, partner, stato)
             WithPortal(Sub(f)
                            f.cmbTipoCaricamento.SelectedIndex = operation
                            f.cmdA4Aziende.PerformClick()
                        End Sub)
-            Dim data As String = PortalFile("A4AZ_")
+            Assert.Empty(Ui.Messages)
+            ' Two owners exported in the same second write the same names; the later one, avv, stays.
+            Dim data As String = String.Concat(Directory.GetFiles(Portal, "A4AZ_*.xml").Where(Function(p) Not p.ToUpper.Contains("GUIDA")).Select(AddressOf File.ReadAllText))
             Assert.Contains("<codice_fiscale>01234567</codice_fiscale>", data)
             Assert.Contains("<sesso>*</sesso>", data)
             Assert.Contains("<tipo_anagrafica>3</tipo_anagrafica>", data)
-            Assert.Single(Directory.GetFiles(Portal, "A4AZ_Guida_*.xml"))
+            Assert.Contains(Directory.GetFiles(Portal, "A4AZ_Guida_*.xml"), Function(p) File.ReadAllText(p).Contains("<re_cod_azienda>" & owner & "</re_cod_azienda>"))
             Assert.Equal(expected, db.Sql("SELECT CONVERT(NVARCHAR, StatoTP) + DescrStato FROM R_AnagraficheProprietari_TP"))
             Assert.Equal(expected, db.Sql("SELECT CONVERT(NVARCHAR, StatoTP) + DescrStato FROM R_UtentiProprietari_TP"))
+            Assert.Equal(expected, db.Sql("SELECT CONVERT(NVARCHAR, StatoTP) + DescrStato FROM R_AnagraficheProprietari_TP WHERE R_Id_Prop=@p0", partner))
         End Using
     End Sub
 

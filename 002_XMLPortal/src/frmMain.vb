@@ -721,8 +721,8 @@ Public Class frmMain
     End Function
 
     ''' <summary>
-    ''' Writes the guide for one owner and returns the file name ByRef without folder. Only CF is
-    ''' checked for DBNull; Piva and Id_Utente are written as they convert. TIPO_OPERAZIONE receives
+    ''' Writes the guide for one owner and returns the file name ByRef without folder. A null CF or
+    ''' Piva is written empty; Id_Utente is written as it converts. TIPO_OPERAZIONE receives
     ''' the combo text, such as INSERISCI.
     ''' </summary>
     Public Sub Crea_XML_Guida_ANAGRAFICA4AZIENDE(ByRef szNomeFileXML As String, ByVal szTipo_Op As String, ByVal cllUte As Collection)
@@ -754,7 +754,7 @@ Public Class frmMain
         Else
             myXmlTextWriter.WriteElementString("re_codfis_azienda", cllUte("CF"))
         End If
-        myXmlTextWriter.WriteElementString("re_piva_azienda", cllUte("Piva"))
+        myXmlTextWriter.WriteElementString("re_piva_azienda", cllUte("Piva").ToString)
         myXmlTextWriter.WriteElementString("re_cod_azienda", cllUte("Id_Utente"))
         myXmlTextWriter.WriteElementString("re_sigla_start", "LEGAL")
         myXmlTextWriter.WriteElementString("re_sigla_gruppo_applicativi", "SERVER")
@@ -1398,18 +1398,18 @@ Public Class frmMain
                     szSQL1 = ""
                     szSQL2 = ""
                     ' The chosen operation maps onto states: 1 and 2 become 4 (PUBBLICATO), and 3
-                    ' becomes 0 (NON INSERITO). Both link tables are updated, selecting rows by
-                    ' state alone.
+                    ' becomes 0 (NON INSERITO). Both link tables are updated, selecting this owner's
+                    ' rows by state.
                     Select Case itmAnag.Valore
                         Case 1
-                            szSQL1 = "UPDATE R_AnagraficheProprietari_TP SET StatoTP=4,DescrStato='PUBBLICATO' WHERE StatoTP=1"
-                            szSQL2 = "UPDATE R_UtentiProprietari_TP SET StatoTP=4,DescrStato='PUBBLICATO' WHERE StatoTP=1"
+                            szSQL1 = "UPDATE R_AnagraficheProprietari_TP SET StatoTP=4,DescrStato='PUBBLICATO' WHERE StatoTP=1 AND R_Id_Prop=@Prop"
+                            szSQL2 = "UPDATE R_UtentiProprietari_TP SET StatoTP=4,DescrStato='PUBBLICATO' WHERE StatoTP=1 AND R_Id_Prop=@Prop"
                         Case 2
-                            szSQL1 = "UPDATE R_AnagraficheProprietari_TP SET StatoTP=4,DescrStato='PUBBLICATO' WHERE StatoTP=2"
-                            szSQL2 = "UPDATE R_UtentiProprietari_TP SET StatoTP=4,DescrStato='PUBBLICATO' WHERE StatoTP=2"
+                            szSQL1 = "UPDATE R_AnagraficheProprietari_TP SET StatoTP=4,DescrStato='PUBBLICATO' WHERE StatoTP=2 AND R_Id_Prop=@Prop"
+                            szSQL2 = "UPDATE R_UtentiProprietari_TP SET StatoTP=4,DescrStato='PUBBLICATO' WHERE StatoTP=2 AND R_Id_Prop=@Prop"
                         Case 3
-                            szSQL1 = "UPDATE R_AnagraficheProprietari_TP SET StatoTP=0,DescrStato='NON INSERITO' WHERE StatoTP=3 "
-                            szSQL2 = "UPDATE R_UtentiProprietari_TP SET StatoTP=0,DescrStato='NON INSERITO' WHERE StatoTP=3"
+                            szSQL1 = "UPDATE R_AnagraficheProprietari_TP SET StatoTP=0,DescrStato='NON INSERITO' WHERE StatoTP=3 AND R_Id_Prop=@Prop"
+                            szSQL2 = "UPDATE R_UtentiProprietari_TP SET StatoTP=0,DescrStato='NON INSERITO' WHERE StatoTP=3 AND R_Id_Prop=@Prop"
 
                     End Select
                     If EDITION = 1 Then
@@ -1423,6 +1423,7 @@ Public Class frmMain
                         cnGlobal.Open()
 
                         Dim cmd As New SqlCommand(szSQL1, cnGlobal)
+                        cmd.Parameters.AddWithValue("@Prop", cllUtenti("Id_Utente"))
                         nRighe = cmd.ExecuteNonQuery()
                         cmd.CommandText = szSQL2
                         nRighe = cmd.ExecuteNonQuery()
@@ -1433,9 +1434,11 @@ Public Class frmMain
                         cnGlobal.ConnectionString = Me.cnGlobal.ConnectionString
                         cnGlobal.Open()
                         Dim cmd As New OleDbCommand(szSQL1, cnGlobal)
+                        cmd.Parameters.AddWithValue("@Prop", cllUtenti("Id_Utente"))
                         nRighe = cmd.ExecuteNonQuery()
                         cmd.CommandText = szSQL2
                         nRighe = cmd.ExecuteNonQuery()
+                        cnGlobal.Close()
 
                     End If
 
