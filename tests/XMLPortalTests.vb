@@ -176,11 +176,14 @@ Public Class XMLPortalExportTests
             Dim client As Long = db.Sql("INSERT INTO Anagrafica (Cognome, CodiceFiscale, PartitaIva) VALUES ('Verdi Srl', 'VRDSRL', '0123'); SELECT IDENT_CURRENT('Anagrafica')")
             Dim pra As Long = db.Sql("INSERT INTO Pratica (Posizione, Oggetto, ID_Cliente, ID_Controparte, ControCognome, ID_Contab, ID_referente, ExportToWeb, DataInizio) VALUES ('2026/7', 'Sfratto', @p0, 1, 'Bianchi', @p1, @p1, 1, GETDATE()); SELECT IDENT_CURRENT('Pratica')", client, contab)
             db.Sql("INSERT INTO Scadenze (Codice_Pra, idresponsabile, Scadenza, IsUdienza, Data_Start) VALUES (@p0, @p1, 'Udienza', 1, GETDATE())", pra, contab)
+            ' A case whose counterparty has no Anagrafica row has no data file: the exporter is not run for it.
+            db.Sql("INSERT INTO Pratica (Posizione, Oggetto, ID_Cliente, ID_Controparte, ID_Contab, ExportToWeb, DataInizio) VALUES ('2026/8', 'Recupero', @p0, 0, @p1, 1, GETDATE())", client, contab)
             WithPortal(Sub(f)
                            f.cmbCaricamentoPrat.SelectedIndex = 0
                            f.cmdExpPrat.PerformClick()
                        End Sub)
             Assert.Empty(Ui.Messages)
+            Assert.DoesNotContain("ERROR", File.ReadAllText(Path.Combine(Application.StartupPath, "Elaborati", "export2tp.log")))
             Assert.Contains("<re_pz>2026/7</re_pz>", PortalFile("FS_"))
             Assert.Contains("Referente", PortalFile("RIF_"))
             Assert.Contains("Udienza", PortalFile("DET_"))

@@ -1622,6 +1622,7 @@ Public Class frmMain
                 xmlDOC.Save(szNomeFile)
 
                 szPraticaGuida = Crea_XML_FASCICOLO(CLng(rowPRATICA("id_pra")))
+                If szPraticaGuida = "" Then Continue For
 
                 CaricaSettings()
                 PulisciLog()
@@ -1658,10 +1659,10 @@ Public Class frmMain
     ''' <summary>
     ''' Writes the data file for one practice from FS_FascicoliDati.xml and returns its full path,
     ''' or "" on failure. Because of the inner join, a practice needs an Anagrafica row for its
-    ''' ID_Controparte to produce any row.
+    ''' ID_Controparte to produce any row; without one it also returns "".
     ''' </summary>
     Private Function Crea_XML_FASCICOLO(ByVal idPra As Long) As String
-        Dim szNomeFile As String = Now.ToString()
+        Dim szNomeFile As String = ""
         Dim szDirDestinazione As String = szPathElaborazioni & "FASCICOLI\"
 
         Try
@@ -1851,8 +1852,8 @@ Public Class frmMain
     ''' Sends the practice's references, each as a &lt;riferimento&gt; with fiscal code and VAT
     ''' number stripped of spaces. These are the referente user ("Referente"), the contab user
     ''' ("Titolare Contabilità") and every person linked through R_PraQualifiche with their
-    ''' qualifica text. Nothing is sent when the guide could not be written. Failures show no
-    ''' message; the handler only deletes the two files.
+    ''' qualifica text. Nothing is sent when the guide could not be written. A failure shows its
+    ''' message, and the handler deletes the two files.
     ''' </summary>
     Private Sub Crea_XML_RIFERIMENTI(ByVal idPra As Long)
 
@@ -1990,6 +1991,7 @@ Public Class frmMain
 
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
             If System.IO.File.Exists(szNomeFileRIF) = True Then
                 System.IO.File.Delete(szNomeFileRIF)
                 System.IO.File.Delete(szPathfileXMLGUIDA)
@@ -2224,6 +2226,7 @@ Public Class frmMain
                 EsportaVersoTP(szExe, szHttp, szNomeFileRIF, szPathfileXMLGUIDA, szPathElaborazioni + "export2tp.log", szPathElaborazioni + "export2tp.err", "", "", False)
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
             If System.IO.File.Exists(szNomeFileRIF) = True Then
                 System.IO.File.Delete(szNomeFileRIF)
                 System.IO.File.Delete(szPathfileXMLGUIDA)
