@@ -951,7 +951,7 @@ Public Class frmMain
     ''' <summary>
     ''' For each document at the chosen Pub_TeamPortal state, copies the template
     ''' SD_ServiziDocumentali.xml and the document file into SD\ and fills the template's fields. It
-    ''' then runs the exporter and, on exit code 0, moves the state.
+    ''' then runs the exporter on that pair and, on exit code 0, moves that document's state.
     ''' </summary>
     Private Sub Crea_Xml_SD_DOCUMENTI()
         Dim szDocumento As String
@@ -1112,8 +1112,6 @@ Public Class frmMain
 
                 xmlDOC.Save(szNomeFile)
 
-            Next
-
             '4. Connessione a exportatore passando XX
             CaricaSettings()
             PulisciLog()
@@ -1127,24 +1125,27 @@ Public Class frmMain
                 szSQL = ""
                 Select Case operazione_Doc.Valore
                     Case 1
-                        szSQL = "UPDATE Documenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=1"
+                        szSQL = "UPDATE Documenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=1 AND Id=@Id"
                     Case 2
-                        szSQL = "UPDATE Documenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=2"
+                        szSQL = "UPDATE Documenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=2 AND Id=@Id"
                     Case 3
-                        szSQL = "UPDATE Documenti SET Pub_TeamPortal=0 WHERE Pub_TeamPortal=3"
+                        szSQL = "UPDATE Documenti SET Pub_TeamPortal=0 WHERE Pub_TeamPortal=3 AND Id=@Id"
 
                 End Select
 
                 If EDITION = 1 Then
                     Dim cmd As New SqlCommand(szSQL, cnGlobalSQL)
+                    cmd.Parameters.AddWithValue("@Id", rowDocumento("id"))
                     Dim nRighe As Integer = cmd.ExecuteNonQuery()
                 Else
                     Dim cmd As New OleDbCommand(szSQL, cnGlobal)
+                    cmd.Parameters.AddWithValue("@Id", rowDocumento("id"))
                     Dim nRighe As Integer = cmd.ExecuteNonQuery()
                 End If
 
                 MessageBox.Show("Esportazione Documenti effettuata", "Esportazione Teamportal", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
+            Next
 
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -1160,9 +1161,8 @@ Public Class frmMain
 
     ''' <summary>
     ''' Adds one &lt;anag&gt; per owner of the document in R_ProprietariDocumenti whose fiscal code
-    ''' is not empty, with fixed flags: SMS False, GM True, EMAIL False. xmlNod is ByRef, so the
-    ''' reassignments below also change the caller's variable. The caller selects a new node before
-    ''' using it again.
+    ''' is not empty, with fixed flags: SMS False, GM True, EMAIL False, under xmlNod, the
+    ''' gruppo_anag node of the block being filled.
     ''' </summary>
     Private Sub Crea_SD_Gruppi_ANAG(ByRef xmlDocumento As XmlDocument, ByRef xmlNod As XmlNode, ByVal idPra As Long, ByVal bUtenti As Boolean)
 
@@ -1200,41 +1200,39 @@ Public Class frmMain
             If bUtenti = True Then
                 If rowAnag("cf").ToString <> "" Then
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "anag", "")
-                    xmlNod.AppendChild(xmlNode)
-                    xmlNod = xmlDocumento.SelectSingleNode("//EXPORT2TP/DATI/sd001_re_azienda_proprietaria_id_bp003/gruppo_anag/anag")
+                    Dim xmlAnag As XmlNode = xmlNod.AppendChild(xmlNode)
 
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "re_codfis", "")
                     xmlNode.InnerText = rowAnag("cf").ToString
-                    xmlNod.AppendChild(xmlNode)
+                    xmlAnag.AppendChild(xmlNode)
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "notifica_SMS", "")
                     xmlNode.InnerText = "False"
-                    xmlNod.AppendChild(xmlNode)
+                    xmlAnag.AppendChild(xmlNode)
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "notifica_GM", "")
                     xmlNode.InnerText = "True"
-                    xmlNod.AppendChild(xmlNode)
+                    xmlAnag.AppendChild(xmlNode)
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "notifica_EMAIL", "")
                     xmlNode.InnerText = "False"
-                    xmlNod.AppendChild(xmlNode)
+                    xmlAnag.AppendChild(xmlNode)
                 End If
 
             Else
                 If rowAnag("codicefiscale").ToString <> "" Then
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "anag", "")
-                    xmlNod.AppendChild(xmlNode)
-                    xmlNod = xmlDocumento.SelectSingleNode("//EXPORT2TP/DATI/sd001_re_azienda_destinataria_id_bp003/gruppo_anag/anag")
+                    Dim xmlAnag As XmlNode = xmlNod.AppendChild(xmlNode)
 
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "re_codfis", "")
                     xmlNode.InnerText = Replace(rowAnag("codicefiscale").ToString, " ", "")
-                    xmlNod.AppendChild(xmlNode)
+                    xmlAnag.AppendChild(xmlNode)
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "notifica_SMS", "")
                     xmlNode.InnerText = "False"
-                    xmlNod.AppendChild(xmlNode)
+                    xmlAnag.AppendChild(xmlNode)
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "notifica_GM", "")
                     xmlNode.InnerText = "True"
-                    xmlNod.AppendChild(xmlNode)
+                    xmlAnag.AppendChild(xmlNode)
                     xmlNode = xmlDocumento.CreateNode(XmlNodeType.Element, "", "notifica_EMAIL", "")
                     xmlNode.InnerText = "False"
-                    xmlNod.AppendChild(xmlNode)
+                    xmlAnag.AppendChild(xmlNode)
                 End If
 
             End If
