@@ -1473,6 +1473,7 @@ Public Class frmMain
             szHttp = rds.Item("http")
             szExe = rds.Item("PathExport")
         End If
+        rds.Close()
     End Sub
 
     Private Sub OpenXMLPortalConnection()

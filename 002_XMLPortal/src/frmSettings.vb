@@ -22,6 +22,7 @@ Public Class frmSettings
                 chk5012.Checked = CBool(dtrSett("L5012"))
                 chk5014.Checked = CBool(dtrSett("L5014"))
             End If
+            dtrSett.Close()
         Catch err As Exception
             MsgBox(err.Message)
         End Try
@@ -42,5 +43,9 @@ Public Class frmSettings
         Catch err As Exception
             MsgBox(err.Message)
         End Try
+    End Sub
+
+    Private Sub frmSettings_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        If cnSett IsNot Nothing Then cnSett.Close()
     End Sub
 End Class
