@@ -162,6 +162,40 @@ Public Class LexDocumentTests
     End Sub
 
     <Fact>
+    Public Sub RiordinaTutteNeedsASupervisorRowAndABackup()
+        Using db As New Forum32
+            Dim id As Long = Pratica(db, "12/A", "Rossi Mario", "Bianchi Luca")
+            Dim szAtto As String = Path.Combine(db.Folder, "atto.txt")
+            File.WriteAllText(szAtto, "a")
+            ' A title longer than the backup table's column: the bulk copy fails.
+            Documento(db, id, "Atto " & New String("x"c, 300), szAtto, False)
+            Dim szLog As String = Path.Combine(Path.GetDirectoryName(GetType(LexDocument.frmMain).Assembly.Location), "LexDocument.log")
+            File.Delete(szLog)
+            db.Sql("UPDATE Utenti SET NomeUtente='ALTRO' WHERE ID_Utente=2")
+            Ui.Run(Sub()
+                       Dim f As LexDocument.frmMain = LexDocument.My.MyProject.Forms.frmMain
+                       f.Show()
+                       Ui.Pump()
+                       ' No supervisor row and the login cancelled.
+                       Ui.OnShown(Of LexDocument.LoginForm1)(Sub(l) l.Cancel.PerformClick())
+                       f.cmdRiallineaALL.PerformClick()
+                       db.Sql("UPDATE Utenti SET NomeUtente='SUPERVISORE' WHERE ID_Utente=2")
+                       Ui.OnShown(Of LexDocument.LoginForm1)(Sub(l)
+                                                                 l.PasswordTextBox.Text = "supervisore"
+                                                                 l.OK.PerformClick()
+                                                             End Sub)
+                       f.cmdRiallineaALL.PerformClick()
+                   End Sub)
+            Assert.Equal("ATTENZIONE!" & vbCrLf & "Non si possiedono le credenziali per l'operazione", Ui.Messages(0))
+            Assert.StartsWith("ATTENZIONE! Si vuole procedere", Ui.Messages(1))
+            Assert.Equal("ATTENZIONE!" & vbCrLf & "Backup della tabella Documenti non riuscito: riordino non eseguito", Ui.Messages(2))
+            Assert.Equal(3, Ui.Messages.Count)
+            Assert.Contains("Routine : CreaBackUpTabellaDocumenti", File.ReadAllText(szLog))
+            Assert.Equal(szAtto, db.Sql("SELECT Posizione FROM Documenti WHERE Codice_Pra=@p0", id))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnnullaCloses()
         Using db As New Forum32
             Ui.Run(Sub()

@@ -456,7 +456,9 @@ Public Class frmMain
 
         frm.ShowDialog()
 
-        If PASSWORD = CaricaSupervisore() Then
+        ' An empty password from a failed or empty lookup grants nothing.
+        Dim sSupervisore As String = CaricaSupervisore()
+        If sSupervisore <> "" AndAlso PASSWORD = sSupervisore Then
             ' PASSWORD is cleared on both outcomes, right after the comparison.
             PASSWORD = ""
 
@@ -471,9 +473,12 @@ Public Class frmMain
                 Me.Cursor = Cursors.WaitCursor
                 Me.Text = "Riallinemanto in corso attendere prego....."
                 ' The backup copies Documenti before any Posizione is rewritten. A failed backup
-                ' is logged inside CreaBackUpTabellaDocumenti and does not stop the next step.
-                CreaBackUpTabellaDocumenti()
-                RiallineamentoALL_FOLDER()
+                ' is logged inside CreaBackUpTabellaDocumenti and stops the realignment.
+                If CreaBackUpTabellaDocumenti() Then
+                    RiallineamentoALL_FOLDER()
+                Else
+                    MessageBox.Show("ATTENZIONE!" & vbCrLf & "Backup della tabella Documenti non riuscito: riordino non eseguito", "LexDocument", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
                 Me.Text = "Tool Riordino Documenti"
                 Me.Cursor = Cursors.Default
             End If
@@ -1147,9 +1152,9 @@ Public Class frmMain
 
     ''' <summary>
     ''' This copies all of Documenti into a new table Documenti_&lt;n&gt;, with n derived from the
-    ''' existing Documenti_ tables.
+    ''' existing Documenti_ tables. It returns False, after logging, when the backup fails.
     ''' </summary>
-    Private Sub CreaBackUpTabellaDocumenti()
+    Private Function CreaBackUpTabellaDocumenti() As Boolean
         Dim sSql As String = "select * from INFORMATION_SCHEMA.tables WHERE TABLE_NAME LIKE 'Documenti%' AND TABLE_TYPE= 'BASE TABLE' ORDER BY TABLE_NAME DESC"
         Dim dbCmd As New SqlCommand(sSql, dbConn)
 
@@ -1173,8 +1178,8 @@ Public Class frmMain
                         ' The result is one more than the highest numeric suffix found, whatever
                         ' order the rows come in. With Documenti_3 and Documenti_7 present the new
                         ' table is Documenti_8, and with none it is Documenti_0. A suffix that is
-                        ' not a number makes CInt throw, so no backup table is created and only
-                        ' the log records it.
+                        ' not a number makes CInt throw, so no backup table is created, the log
+                        ' records it and the realignment does not run.
                         If bMaxVal <= CInt(sDb2(1)) Then
                             bMaxVal = CInt(sDb2(1)) + 1
                         End If
@@ -1221,20 +1226,24 @@ Public Class frmMain
 
                 Catch ex As Exception
                     System.Console.WriteLine(ex.Message)
+                    Throw
                 Finally
                     ' Close the SqlDataReader. The SqlBulkCopy
                     ' object is automatically closed at the end
                     ' of the using block.
                     myDr.Close()
+                    sourceConnection.Close()
                 End Try
 
 
             End Using
+            Return True
         Catch ex As Exception
             CreaLogLexDocument("Routine : CreaBackUpTabellaDocumenti " & ex.Message)
+            Return False
         Finally
             If dbConn.State = ConnectionState.Open Then dbConn.Close()
         End Try
 
-    End Sub
+    End Function
 End Class
