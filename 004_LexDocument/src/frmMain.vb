@@ -784,6 +784,9 @@ Public Class frmMain
 
             If dbConn.State = ConnectionState.Closed Then dbConn.Open()
             dbCmd.ExecuteNonQuery()
+            ' The rows of the files inside the folder follow it to its new path.
+            dbCmd.CommandText = "UPDATE Documenti SET Posizione=Replace(Posizione,@OldCartella,@NewCartella) WHERE PATINDEX(@OldCartella + '[\/]%',Posizione)>0 "
+            dbCmd.ExecuteNonQuery()
         Catch ex As Exception
             CreaLogLexDocument("Routine : SalvaLinkCartellaRinominata " & ex.Message)
         Finally
@@ -1018,13 +1021,16 @@ Public Class frmMain
                         If IO.File.Exists(szOldFile) Then
                             szNewFile = Path.Combine(NuovaCartellaDiPratica, Path.GetFileName(szOldFile))
                             ' Unlike the document pass, there is no rename on collision: when the
-                            ' name is taken, the source file stays where it is.
+                            ' name is taken, the source file stays where it is, and so does its link.
                             If Not IO.File.Exists(szNewFile) Then
                                 Try
                                     IO.File.Move(szOldFile, szNewFile)
                                 Catch ex As Exception
                                     LogAttivita("Il file " & szOldFile & " NON è stato spostato nella cartella " & NuovaCartellaDiPratica)
+                                    Continue For
                                 End Try
+                            Else
+                                Continue For
                             End If
                             Try
                                 InserisciLinkDocumenti(szOldFile, szNewFile, Path.GetFileName(szNewFile), idPrat)
@@ -1069,6 +1075,7 @@ Public Class frmMain
                 End If
             Next oldFolderFascicolo
         Catch ex As Exception
+            CreaLogLexDocument("Routine : Riallinemento_Possibili_Cartelle_Di_Fascicolo " & ex.Message)
         Finally
             If dbConn.State = ConnectionState.Open Then dbConn.Close()
         End Try
