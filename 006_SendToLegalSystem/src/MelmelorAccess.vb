@@ -150,11 +150,12 @@ Public Class MelmelorAccess
         End If
         'Devo annullare le tabelle 
         myDataset.Clear()
+        myDataset.Tables.Clear()
         myAdapter.Fill(myDataset)
         myAdapter.Dispose()
         myDataTable.Clear()
-        ' The returned collection belongs to the shared DataSet. The next call clears its rows, so
-        ' copy anything that has to survive.
+        ' The returned collection belongs to the shared DataSet. The next call clears its rows and
+        ' tables, so copy anything that has to survive.
         Execute = myDataset.Tables
         myDataset.Dispose()
         myAdapter = Nothing
