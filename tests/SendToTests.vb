@@ -147,6 +147,24 @@ Public Class SendToTests
     End Sub
 
     <Fact>
+    Public Sub SpostaWithoutPathRicercheUsesTheFolderOfPathIstat()
+        Using db As New Forum32
+            Seed(db)
+            Registry.SetValue(Forum32.Key & "\Shared", "Id_Pratica", "2")
+            ' A fresh install: no PathRicerche, and PathIstat as the main program writes it.
+            Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\Forum32\Startup", True).DeleteValue("PathRicerche")
+            Registry.SetValue(Forum32.Key & "\Startup", "PathIstat", db.Folder & "\Dati\Istat.mdb")
+            Ui.Run(Sub()
+                       Dim f As frmMain = Start(Path.Combine(Src, "atto.pdf"))
+                       f.btnInsert.PerformClick()
+                       Assert.True(f.IsDisposed)
+                   End Sub)
+            Assert.Empty(Ui.Messages)
+            Assert.True(File.Exists(Path.Combine(db.Folder, "Documenti Pratiche", "Alfa_Beta_Pos_12_A_PID_2_P", "atto.pdf")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CollegamentoFilesWithoutMovingAndUpdatesTheFiledRows()
         Dim szFile As String = Path.Combine(Src, "atto.pdf"), szFolder As String = Path.Combine(Src, "Perizie")
         Using db As New Forum32

@@ -194,14 +194,14 @@ Module mMain
     Friend Function GetPathDocumentiPratica() As String
 
         If myMelmelorAccess.Edition = 1 Then
-            GetPathDocumentiPratica = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "PathRicerche", Nothing).ToString.ToLower
-            ' Only an empty PathRicerche falls back to PathIstat.
+            GetPathDocumentiPratica = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "PathRicerche", "").ToString.ToLower
+            ' An empty or missing PathRicerche falls back to PathIstat.
             If GetPathDocumentiPratica = Nothing Then
-                GetPathDocumentiPratica = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "PathIstat", Nothing).ToString.ToLower
+                GetPathDocumentiPratica = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "PathIstat", "").ToString.ToLower
                 GetPathDocumentiPratica = GetPathDocumentiPratica.Replace("\dati\istat.mdb", Nothing)
             End If
         Else
-            GetPathDocumentiPratica = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "PathMDB", Nothing).ToString.ToLower
+            GetPathDocumentiPratica = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "PathMDB", "").ToString.ToLower
             GetPathDocumentiPratica = GetPathDocumentiPratica.Replace("\dati\forum32.mdb", Nothing)
         End If
         ' Removing any existing "documenti pratiche" before appending keeps it from appearing
