@@ -189,6 +189,27 @@ Public Class SendToTests
     End Sub
 
     <Fact>
+    Public Sub CollegamentoInTheAccessEditionFilesTheItems()
+        Dim szFile As String = Path.Combine(Src, "atto.pdf")
+        Using db As New Forum32
+            Seed(db)
+            Registry.SetValue(Forum32.Key & "\Startup", "Edition", "0")
+            Registry.SetValue(Forum32.Key & "\Startup", "PathMDB", Path.Combine(db.Folder, "db", "Forum32.db"))
+            Ui.Run(Sub()
+                       Dim f As frmMain = Start(szFile)
+                       Choose(f.cmbCliente, "Alfa Mario")
+                       f.dgvFiles.Rows(0).Cells("colCategories").Value = "Atti"
+                       f.chkLink.Checked = True
+                       f.btnInsert.PerformClick()
+                   End Sub)
+            Assert.Equal({"I file sono stati allegati correttamente alla pratica selezionata."}, Ui.Messages)
+            Dim rows = db.Rows("SELECT Codice_Pra, Titolo, Posizione, IsCartella, Categoria, Pub_TeamPortal FROM Documenti").Cast(Of DataRow) _
+                .Select(Function(r) String.Join("|", r.ItemArray)).ToArray()
+            Assert.Equal({"2|atto|" & szFile & "|False|Atti|0"}, rows)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WithoutFilesOrCaseItSaysSoAndAnnullaCloses()
         Ui.Run(Sub()
                    Dim f As frmMain = Start()

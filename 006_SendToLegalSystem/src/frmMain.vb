@@ -280,7 +280,9 @@ Public Class frmMain
 							"ORDER BY Posizione"
 			myMelmelorAccess.OleDbCommand = "SELECT ID_Pra,Posizione,Oggetto,Anagrafica.ID_Ana,ID_Cliente,ID_Controparte,Pratica.ControCognome, " & _
 											" Trim([Anagrafica].[Cognome])+' '+ IIf(isnull([Anagrafica].[Nome])  ,'', Trim([Anagrafica].[Nome])) AS Cliente,  " & _
-											" IIf([Id_ControParte]=1,Trim([ControCognome])+ ' ' + IIf(ISNULL([ControNome]),'',Trim([Contronome])),[Anagrafica_1].[Cognome]+ ' ' + IIf(ISNULL([Anagrafica_1].[Nome]),'',[Anagrafica_1].[Nome])) AS Controparte " & _
+											" IIf([Id_ControParte]=1,Trim([ControCognome])+ ' ' + IIf(ISNULL([ControNome]),'',Trim([Contronome])),[Anagrafica_1].[Cognome]+ ' ' + IIf(ISNULL([Anagrafica_1].[Nome]),'',[Anagrafica_1].[Nome])) AS Controparte, " & _
+											" LTrim([Anagrafica].[Cognome]) AS ClienteToDoc,  " & _
+											" IIf([Id_ControParte]=1,LTrim([ControCognome]),[Anagrafica_1].[Cognome]) AS ControparteToDoc " & _
 											" FROM Anagrafica AS Anagrafica_1 RIGHT JOIN (Anagrafica INNER JOIN Pratica ON Anagrafica.ID_Ana = Pratica.ID_Cliente) ON Anagrafica_1.ID_Ana = Pratica.ID_Controparte " & _
 											"WHERE(((Pratica.ID_Pra) <> 1)) " & _
 											"ORDER BY Posizione"
@@ -589,7 +591,7 @@ Public Class frmMain
 
 		Try
 			If ( _
-				myMelmelorAccess.mySqlConnection.State = ConnectionState.Closed _
+				myMelmelorAccess.Edition = 1 And myMelmelorAccess.mySqlConnection.State = ConnectionState.Closed _
 				) Then
 				myMelmelorAccess.mySqlConnection.Open()
 			End If

@@ -194,9 +194,10 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        ''' <summary>The field's value in the selected row; Nothing when no row is selected.</summary>
+        ''' <summary>The field's value in the selected row; Nothing when no row is selected or the row has no such field.</summary>
         Public Function GetColumnValue(ByVal fieldName As String) As Object
             If SelectedIndex < 0 Then Return Nothing
+            If System.ComponentModel.TypeDescriptor.GetProperties(SelectedItem).Find(fieldName, True) Is Nothing Then Return Nothing
             Return FilterItemOnProperty(SelectedItem, fieldName)
         End Function
 
