@@ -521,6 +521,7 @@ Public Class frmMain
 					If Not boolSuccess Then
 						MessageBox.Show("A causa di un errore i file non sono stati allegati alla pratica selezionata." & vbNewLine & vbNewLine & "Il programma verrà chiuso.", "Si è verificato un errore", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 						Me.Dispose()
+						Exit For
 					End If
 				Else
 					Try

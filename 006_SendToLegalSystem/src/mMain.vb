@@ -99,7 +99,7 @@ Module mMain
                                         ByVal strControparte As String) As String
 
         Dim strReturn As String = ""
-        Dim cmdJoin As New SqlCommand("SELECT StrutturaCartelle FROM ConfigGenerale", myMelmelorAccess.mySqlConnection), drJoin As SqlDataReader
+        Dim cmdJoin As New SqlCommand("SELECT StrutturaCartelle FROM ConfigGenerale", myMelmelorAccess.mySqlConnection), drJoin As SqlDataReader = Nothing
 
         Try
 
@@ -182,6 +182,7 @@ Module mMain
             OttieniNomePerCartellaDiPratica_SINGOLA = strReturn
 
         Catch ex As Exception
+            If Not drJoin Is Nothing Then drJoin.Close()
             OttieniNomePerCartellaDiPratica_SINGOLA = ""
         End Try
 
