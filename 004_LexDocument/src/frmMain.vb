@@ -52,7 +52,9 @@ Public Class frmMain
 
             myMelmelorAccess.OleDbCommand = "SELECT ID_Pra,Posizione,Oggetto,Anagrafica.ID_Ana,ID_Cliente,ID_Controparte, " & _
                       " Trim([Anagrafica].[Cognome])+' '+ IIf(isnull([Anagrafica].[Nome])  ,'', Trim([Anagrafica].[Nome])) AS Cliente,  " & _
-                      " IIf([Id_ControParte]=1,Trim([ControCognome])+ ' ' + IIf(ISNULL([ControNome]),'',Trim([Contronome])),[Anagrafica_1].[Cognome]+ ' ' + IIf(ISNULL([Anagrafica_1].[Nome]),'',[Anagrafica_1].[Nome])) AS Controparte " & _
+                      " IIf([Id_ControParte]=1,Trim([ControCognome])+ ' ' + IIf(ISNULL([ControNome]),'',Trim([Contronome])),[Anagrafica_1].[Cognome]+ ' ' + IIf(ISNULL([Anagrafica_1].[Nome]),'',[Anagrafica_1].[Nome])) AS Controparte, " & _
+                      " LTrim([Anagrafica].[Cognome]) AS ClienteToDoc,  " & _
+                      " IIf([Id_ControParte]=1,LTrim([ControCognome]),[Anagrafica_1].[Cognome]) AS ControparteToDoc " & _
                       " FROM Anagrafica AS Anagrafica_1 RIGHT JOIN (Anagrafica INNER JOIN Pratica ON Anagrafica.ID_Ana = Pratica.ID_Cliente) ON Anagrafica_1.ID_Ana = Pratica.ID_Controparte" & _
                       " WHERE(((Pratica.ID_Pra) <> 1)) ORDER BY Posizione"
 
