@@ -681,13 +681,13 @@ Public Class frmMain
 
 			End If
 
-			myMelmelorAccess.ExecuteNonQuery(Nothing)
+			Dim boolEseguito As Boolean = myMelmelorAccess.ExecuteNonQuery(Nothing)
 
 			Refresh()
 			UseWaitCursor = False
 			Refresh()
 
-			AddUpdateDocument = True
+			AddUpdateDocument = boolEseguito
 
 		Catch ex As Exception
 
