@@ -46,6 +46,9 @@ Public Class OutlookAddinTests
     <Fact>
     Public Sub StartAddsTheToolbarAndNewMailsGetInviaUntilTheyClose()
         Dim inspector As Outlook.Inspector = Nothing
+        ' Outlook starts again while the bar of the first start is still there.
+        Ui.Run(AddressOf AddIn.FinishInitialization)
+        Assert.Empty(Ui.Messages)
         Run(Sub(w)
                 Assert.Equal({"Salva email in LegalSystem", "Sincronizza contatti", "Opzioni Sincronizzazione"}, Captions(w, "LegalSystem"))
                 Button(w, "Standard", "Nuovo messaggio").PerformClick()
@@ -183,8 +186,8 @@ Public Class OutlookAddinTests
         Assert.Equal(2, Ui.Messages.Count)
     End Sub
 
-    ''' <summary>The user writes a new mail to szTo and clicks "Invia da LegalSystem", filing it into case 12/A; returns the mail's window.</summary>
-    Private Shared Function Invia(ByVal w As Form, ByVal szTo As String, ByRef grid As Boolean) As Form
+    ''' <summary>The user writes a new mail to szTo and clicks "Invia da LegalSystem", filing it into case 12/A (or clicking Annulla); returns the mail's window.</summary>
+    Private Shared Function Invia(ByVal w As Form, ByVal szTo As String, ByRef grid As Boolean, Optional ByVal annulla As Boolean = False) As Form
         Button(w, "Standard", "Nuovo messaggio").PerformClick()
         Dim mail As Form = Application.OpenForms.OfType(Of Host.InspectorWindow).Single()
         mail.Controls.Find("To", True)(0).Text = szTo
@@ -192,7 +195,7 @@ Public Class OutlookAddinTests
         Dim shown As Boolean
         OnMain(Sub(f)
                    shown = f.pnGrid.Visible
-                   FileInto(f, "12/A")
+                   If annulla Then f.btnAnnulla.PerformClick() Else FileInto(f, "12/A")
                End Sub)
         Button(mail, "Standard", "LS_Invia").PerformClick()
         Ui.Pump()
@@ -235,6 +238,24 @@ Public Class OutlookAddinTests
             Assert.Equal("Proposta", Folder(Outlook.OlDefaultFolders.olFolderDrafts).Cast(Of Outlook.MailItem).Single().Subject)
             Assert.Equal(0, Folder(Outlook.OlDefaultFolders.olFolderSentMail).Count)
             Assert.Equal(2, Filed(db).Length)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InviaThenAnnullaNeitherFilesNorSendsTheMail()
+        Using db As New Forum32
+            Seed(db)
+            Dim grid As Boolean, closed As Boolean = True
+            Run(Sub(w)
+                    Dim mail As Form = Invia(w, "beta@example.com", grid, True)
+                    closed = mail.IsDisposed
+                    mail.Close()
+                End Sub)
+            Assert.Empty(Ui.Messages)
+            Assert.False(closed)
+            Assert.Equal("Proposta", Folder(Outlook.OlDefaultFolders.olFolderDrafts).Cast(Of Outlook.MailItem).Single().Subject)
+            Assert.Equal(0, Folder(Outlook.OlDefaultFolders.olFolderSentMail).Count)
+            Assert.Empty(Filed(db))
         End Using
     End Sub
 

@@ -201,30 +201,27 @@ Partial Public NotInheritable Class ThisApplication
 
         Try
 
-            Dim trovato As Boolean = False
-
             'Cerco se esiste la barra
             For Each am In Me.otl_Explorer.CommandBars
                 ' Both this lookup and RimuoviToolbar find the bar by the name "LegalSystem".
                 ' Change them together.
                 If am.Name = "LegalSystem" Then
-                    trovato = True
                     'Cancello la barra precedente
                     am.Delete()
                 End If
             Next
 
             'Inserisco la barra
-            If Not trovato Then
-                ' Temporary:=True means Office discards the bar when Outlook closes, so it is
-                ' rebuilt on each start.
-                otl_Toolbar = Me.otl_Explorer.CommandBars.Add(Name:="LegalSystem", Position:=Office.MsoBarPosition.msoBarTop, MenuBar:=False, Temporary:=True)
-            End If
+            ' Temporary:=True means Office discards the bar when Outlook closes, so it is
+            ' rebuilt on each start.
+            otl_Toolbar = Me.otl_Explorer.CommandBars.Add(Name:="LegalSystem", Position:=Office.MsoBarPosition.msoBarTop, MenuBar:=False, Temporary:=True)
 
             'Mostro la barra
             otl_Toolbar.Visible = True
 
         Catch ex As Exception
+            ' Startup shows the error, and no button is added to a missing bar.
+            Throw
         End Try
 
     End Sub
@@ -341,7 +338,7 @@ Partial Public NotInheritable Class ThisApplication
 
         Try
             'Cerco se esiste la barra e il tuo pulsante di comando
-            For Each b In Me.otl_Application.ActiveInspector.CommandBars("Standard").Controls
+            For Each b In Me.otl_CurrentInspector.CommandBars("Standard").Controls
                 ' This matches on Tag or Caption, so it also deletes a copy whose tag was
                 ' lost. Keep both values in step with AggiungiPulsanteInvio.
                 If b.Tag = "LS_Invia" Or b.Caption = "Invia da LegalSystem" Then
@@ -446,16 +443,17 @@ Partial Public NotInheritable Class ThisApplication
             ' marks the composed mail, while btnSalvaLegalSystem_Click uses "selection".
             strSender = "inspector"
             myForm = New frmMain
-            myForm.ShowDialog()
 
-            Try
-                ' The ShowDialog result is not checked. This line runs however frmMain was
-                ' closed.
-                otl_MailItem.Send()
-                MessageBox.Show("L'email è stata aggiunta alla pratica, è stata salvata nella cartella ed è stata inviata.", "Email inviata", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            Catch ex As Exception
-                MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Routine : btnInviaLegalSystem_Click - Invio email", "Si è verificato un errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            End Try
+            ' The mail is sent only when frmMain was closed with Ok. Annulla or closing the
+            ' window leaves it unsent in its inspector.
+            If myForm.ShowDialog() = DialogResult.OK Then
+                Try
+                    otl_MailItem.Send()
+                    MessageBox.Show("L'email è stata aggiunta alla pratica, è stata salvata nella cartella ed è stata inviata.", "Email inviata", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Catch ex As Exception
+                    MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Routine : btnInviaLegalSystem_Click - Invio email", "Si è verificato un errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                End Try
+            End If
 
             myForm.Dispose()
         Catch ex As Exception

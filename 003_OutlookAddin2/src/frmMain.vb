@@ -344,6 +344,8 @@ Public Class frmMain
         End Select
         ' Shown whatever the outcome. Each failed save or insert has already shown its own error.
         MessageBox.Show("I messaggi di posta selezionati sono stati salvati.", "LegalSystem OutloookAddin", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        ' Tells the inspector's caller that the user filed the mail (Annulla leaves None).
+        DialogResult = DialogResult.OK
         Dispose()
     End Sub
 
