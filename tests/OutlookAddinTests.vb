@@ -126,6 +126,8 @@ Public Class OutlookAddinTests
             Received("A3", "Altro")
             Dim szStamp As String = Stamp(), listed As String() = Nothing
             Run(Sub(w)
+                    ' An office whose Windows writes dates month first.
+                    Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
                     For Each row As ListViewItem In w.Items.Items
                         row.Selected = True
                     Next

@@ -135,7 +135,9 @@ Public Class frmMain
             ' Same rows as the SqlCommand text, written with Access functions (Trim, IIf, IsNull).
             myMelmelorAccess.OleDbCommand = "SELECT ID_Pra,Posizione,Oggetto,Anagrafica.ID_Ana,ID_Cliente,ID_Controparte,Pratica.ControCognome, " & _
                                            " Trim([Anagrafica].[Cognome])+' '+ IIf(isnull([Anagrafica].[Nome])  ,'', Trim([Anagrafica].[Nome])) AS Cliente, " & _
-                                           " IIf([Id_ControParte]=1,Trim([ControCognome])+ ' ' + IIf(ISNULL([ControNome]),'',Trim([Contronome])),[Anagrafica_1].[Cognome]+ ' ' + IIf(ISNULL([Anagrafica_1].[Nome]),'',[Anagrafica_1].[Nome])) AS Controparte " & _
+                                           " IIf([Id_ControParte]=1,Trim([ControCognome])+ ' ' + IIf(ISNULL([ControNome]),'',Trim([Contronome])),[Anagrafica_1].[Cognome]+ ' ' + IIf(ISNULL([Anagrafica_1].[Nome]),'',[Anagrafica_1].[Nome])) AS Controparte, " & _
+                                           " Trim([Anagrafica].[Cognome]) AS ClienteToDoc, " & _
+                                           " IIf([Id_ControParte]=1,Trim([ControCognome]),[Anagrafica_1].[Cognome]) AS ControparteToDoc " & _
                                            " FROM Anagrafica AS Anagrafica_1 RIGHT JOIN (Anagrafica INNER JOIN Pratica ON Anagrafica.ID_Ana = Pratica.ID_Cliente) ON Anagrafica_1.ID_Ana = Pratica.ID_Controparte " & _
                                            "WHERE(((Pratica.ID_Pra) <> 1)) " & _
                                            "ORDER BY Posizione"
@@ -403,8 +405,9 @@ Public Class frmMain
                 CMD_Ins_Documento.Parameters.AddWithValue("IsCartella", 0)
                 CMD_Ins_Documento.Parameters.AddWithValue("IsCartellaFascicolo", 0)
             End If
-            ' Sent as a short date string in the current culture, with no time part.
-            CMD_Ins_Documento.Parameters.AddWithValue("DataCreazione", Now.ToShortDateString)
+            ' DataCreazione is text: sent as dd/MM/yyyy whatever the client's culture, with no
+            ' time part.
+            CMD_Ins_Documento.Parameters.AddWithValue("DataCreazione", Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
             CMD_Ins_Documento.Connection = myMelmelorAccess.mySqlConnection
             ' The connection is shared with the lookup loading. The form's Disposed handler closes
             ' it.

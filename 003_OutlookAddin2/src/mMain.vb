@@ -39,9 +39,10 @@ Module mMain
     End Sub
 
     Function TYPED_ORA(ByVal szElement As Object) As String
-        ' Style 120 reads yyyy-mm-dd hh:mi:ss. The ":" in the format string takes the culture's
-        ' time separator, so "." is turned back into ":".
-        TYPED_ORA = "CONVERT (DATETIME,'" & Format(CType(szElement, Date), "yyyy-MM-dd HH:mm:ss").Replace(".", ":") & "', 120) "
+        ' szElement is the dd/MM/yyyy HH:mm:ss text the callers write with Format, so it is read
+        ' back in that order whatever the culture's. Style 120 reads yyyy-mm-dd hh:mi:ss. The
+        ' ":" in the format string takes the culture's time separator, so "." is turned back into ":".
+        TYPED_ORA = "CONVERT (DATETIME,'" & Format(Date.ParseExact(szElement, "dd/MM/yyyy HH:mm:ss", Nothing), "yyyy-MM-dd HH:mm:ss").Replace(".", ":") & "', 120) "
     End Function
     Function TYPED(ByVal szElement As Object) As String
         ' Style 105 expects dd-mm-yyyy, and the text is inserted unchanged, so the caller must
