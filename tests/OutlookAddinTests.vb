@@ -275,9 +275,10 @@ Public Class OutlookAddinTests
         Return c
     End Function
 
-    ''' <summary>"Sincronizza contatti", then Sincronizza on frmContatti with Ripristina as given.</summary>
-    Private Shared Sub Sincronizza(Optional ByVal ripristina As Boolean = False)
+    ''' <summary>"Sincronizza contatti", then Sincronizza on frmContatti with Ripristina as given, in the given culture.</summary>
+    Private Shared Sub Sincronizza(Optional ByVal ripristina As Boolean = False, Optional ByVal culture As String = "it-IT")
         Run(Sub(w)
+                Thread.CurrentThread.CurrentCulture = New CultureInfo(culture)
                 Ui.OnShown(Of frmContatti)(Sub(f)
                                                f.chkRipristina.Checked = ripristina
                                                f.btnSincronizza.PerformClick()
@@ -286,9 +287,17 @@ Public Class OutlookAddinTests
             End Sub)
     End Sub
 
-    <Fact>
-    Public Sub SincronizzaContattiCopiesEachSideToTheOther()
+    ''' <summary>Outlook gives "" for an address field left blank: Anna has no business address, Zeta Snc no home one.</summary>
+    <Theory>
+    <InlineData(1)>
+    <InlineData(0)>
+    Public Sub SincronizzaContattiCopiesEachSideToTheOther(ByVal edition As Integer)
         Using db As New Forum32
+            If edition = 0 Then
+                ' The Access edition, over the catalog's own file.
+                Registry.SetValue(Forum32.Key & "\Startup", "Edition", "0")
+                Registry.SetValue(Forum32.Key & "\Startup", "PathMDB", Path.Combine(db.Folder, "db", "Forum32.db"))
+            End If
             db.Sql("INSERT INTO Anagrafica (Cognome, IsFisicaGiuridica, Sesso, PartitaIva, IndirizzoRes, NumCivicoRes, CapRes, CittaRes, Email, DataUpdate) VALUES ('Verdi Srl', 0, '', '0123', 'Via Roma', '5', '00100', 'Roma', 'verdi@example.com', @p0)", Now.AddDays(-1))
             Dim anna As Outlook.ContactItem = Folder(Outlook.OlDefaultFolders.olFolderContacts).Add()
             anna.FirstName = "Anna"
@@ -297,18 +306,31 @@ Public Class OutlookAddinTests
             anna.GovernmentIDNumber = "BNCNNA80A41L219X"
             anna.HomeAddressStreet = "Via Po, 12"
             anna.HomeAddressCity = "Torino"
+            anna.BusinessAddressStreet = ""
+            anna.BusinessAddressCity = ""
             anna.Body = "Cliente dell'anno" & vbCrLf & "scorso"
             anna.Save()
-            Sincronizza()
+            Dim zeta As Outlook.ContactItem = Folder(Outlook.OlDefaultFolders.olFolderContacts).Add()
+            zeta.LastName = "Zeta Snc"
+            zeta.BusinessAddressStreet = "Corso Francia, 3"
+            zeta.BusinessAddressCity = "Torino"
+            zeta.BusinessTelephoneNumber = "011 555"
+            zeta.HomeAddressStreet = ""
+            zeta.HomeAddressCity = ""
+            zeta.HomeTelephoneNumber = ""
+            zeta.Save()
+            ' An office whose Windows writes dates month first.
+            Sincronizza(culture:="en-US")
             Assert.Empty(Ui.Messages)
             Dim c As Outlook.ContactItem() = Contacts()
-            Assert.Equal({"Bianchi|LegalSystem", "Verdi Srl|LegalSystem"}, c.Select(Function(x) x.LastName & "|" & x.Categories))
+            Assert.Equal({"Bianchi|LegalSystem", "Verdi Srl|LegalSystem", "Zeta Snc|LegalSystem"}, c.Select(Function(x) x.LastName & "|" & x.Categories))
             Assert.Equal({"0123", "Via Roma, 5", "00100", "Roma", "verdi@example.com"}, {c(1).GovernmentIDNumber, c(1).BusinessAddressStreet, c(1).BusinessAddressPostalCode, c(1).BusinessAddressCity, c(1).Email1Address})
-            Dim rows = db.Rows("SELECT Cognome, Nome, IsFisicaGiuridica, Sesso, CodiceFiscale, IndirizzoRes, NumCivicoRes, CittaRes, Note, DataNascita, EntryIdOutlook, OutlookUpdate FROM Anagrafica WHERE ID_Ana <> 1 ORDER BY Cognome").Cast(Of DataRow).ToArray()
+            Dim rows = db.Rows("SELECT Cognome, Nome, IsFisicaGiuridica, Sesso, CodiceFiscale, IndirizzoRes, NumCivicoRes, CittaRes, Note, DataNascita, EntryIdOutlook, OutlookUpdate, NumeroTel FROM Anagrafica WHERE ID_Ana <> 1 ORDER BY Cognome").Cast(Of DataRow).ToArray()
             Assert.Equal({"Bianchi", "Anna", True, "F", "BNCNNA80A41L219X", "Via Po", "12", "Torino", "Cliente dellanno  scorso", #1/1/1900#, c(0).EntryID}, rows(0).ItemArray.Take(11))
             Assert.Equal(c(1).EntryID, rows(1)("EntryIdOutlook"))
+            Assert.Equal({"Zeta Snc", False, "Corso Francia", "3", "Torino", "011 555"}, {rows(2)("Cognome"), rows(2)("IsFisicaGiuridica"), rows(2)("IndirizzoRes"), rows(2)("NumCivicoRes"), rows(2)("CittaRes"), rows(2)("NumeroTel")})
             Assert.True(rows.All(Function(r) CDate(r("OutlookUpdate")) > Now.AddMinutes(-1)))
-            Assert.Equal("1", Registry.GetValue(Forum32.Key & "\Startup", "FiltraOutlook", ""))
+            Assert.Equal("0", Registry.GetValue(Forum32.Key & "\Startup", "FiltraOutlook", ""))
         End Using
     End Sub
 

@@ -76,6 +76,7 @@ Public Class frmContatti
                 End If
 
                 otl_CurrentContact = TryCast(otl_CurrentContact, Microsoft.Office.Interop.Outlook.ContactItem)
+                If otl_CurrentContact Is Nothing Then Continue For
 
                 pgContatti.PerformStep()
                 pgContatti.Refresh()
@@ -94,7 +95,7 @@ Public Class frmContatti
                 intElementi += 1
             Next
 
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\VB and VBA Program Settings\Forum32\Startup", "FiltraOutlook", "1")
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\VB and VBA Program Settings\Forum32\Startup", "FiltraOutlook", IIf(chkFiltra.Checked, "1", "0"))
             lblAttendere.Text = "Sincronizzazione completata !"
             lblAttendere.Refresh()
             System.Threading.Thread.Sleep(2000)
@@ -342,6 +343,7 @@ Public Class frmContatti
                     strDataNascita = "#" & Format(.Birthday, "MM/dd/yyyy").ToString & "#"
                     strDataNascitaTemp = Format(.Birthday, "dd/MM/yyyy").ToString
                     If Format(.Birthday, "dd/MM/yyyy") = "01/01/4501" Then
+                        strDataNascita = "#01/01/1900#"
                         strDataNascitaTemp = "01/01/1900"
                     End If
                 End If
@@ -365,7 +367,7 @@ Public Class frmContatti
                     If .BusinessTelephoneNumber IsNot Nothing Then strNumeroTel = Dopap(.BusinessTelephoneNumber.ToString)
                     If .BusinessFaxNumber IsNot Nothing Then strNumeroFax = Dopap(.BusinessFaxNumber.ToString)
 
-                    If .HomeAddressStreet IsNot Nothing Then
+                    If .HomeAddressStreet <> Nothing Then
                         strIndirizzo = .HomeAddressStreet.ToString
                         If .HomeAddressPostalCode IsNot Nothing Then
                             strCAP = Dopap(.HomeAddressPostalCode.ToString)
@@ -374,10 +376,10 @@ Public Class frmContatti
                         End If
                     End If
 
-                    If .HomeAddressCity IsNot Nothing Then strCitta = Dopap(.HomeAddressCity.ToString)
-                    If .HomeAddressState IsNot Nothing Then strProvincia = Dopap(.HomeAddressState.ToString)
-                    If .HomeTelephoneNumber IsNot Nothing Then strNumeroTel = Dopap(.HomeTelephoneNumber.ToString)
-                    If .HomeFaxNumber IsNot Nothing Then strNumeroFax = Dopap(.HomeFaxNumber.ToString)
+                    If .HomeAddressCity <> Nothing Then strCitta = Dopap(.HomeAddressCity.ToString)
+                    If .HomeAddressState <> Nothing Then strProvincia = Dopap(.HomeAddressState.ToString)
+                    If .HomeTelephoneNumber <> Nothing Then strNumeroTel = Dopap(.HomeTelephoneNumber.ToString)
+                    If .HomeFaxNumber <> Nothing Then strNumeroFax = Dopap(.HomeFaxNumber.ToString)
                 Else
                     If .HomeAddressStreet IsNot Nothing Then
                         strIndirizzo = .HomeAddressStreet.ToString
@@ -393,7 +395,7 @@ Public Class frmContatti
                     If .HomeTelephoneNumber IsNot Nothing Then strNumeroTel = Dopap(.HomeTelephoneNumber.ToString)
                     If .HomeFaxNumber IsNot Nothing Then strNumeroFax = Dopap(.HomeFaxNumber.ToString)
 
-                    If .BusinessAddressStreet IsNot Nothing Then
+                    If .BusinessAddressStreet <> Nothing Then
                         strIndirizzo = .BusinessAddressStreet.ToString
 
                         If .BusinessAddressPostalCode IsNot Nothing Then
@@ -403,10 +405,10 @@ Public Class frmContatti
                         End If
                     End If
 
-                    If .BusinessAddressCity IsNot Nothing Then strCitta = Dopap(.BusinessAddressCity.ToString)
-                    If .BusinessAddressState IsNot Nothing Then strProvincia = Dopap(.BusinessAddressState.ToString)
-                    If .BusinessTelephoneNumber IsNot Nothing Then strNumeroTel = Dopap(.BusinessTelephoneNumber.ToString)
-                    If .BusinessFaxNumber IsNot Nothing Then strNumeroFax = Dopap(.BusinessFaxNumber.ToString)
+                    If .BusinessAddressCity <> Nothing Then strCitta = Dopap(.BusinessAddressCity.ToString)
+                    If .BusinessAddressState <> Nothing Then strProvincia = Dopap(.BusinessAddressState.ToString)
+                    If .BusinessTelephoneNumber <> Nothing Then strNumeroTel = Dopap(.BusinessTelephoneNumber.ToString)
+                    If .BusinessFaxNumber <> Nothing Then strNumeroFax = Dopap(.BusinessFaxNumber.ToString)
                 End If
 
                 If .GovernmentIDNumber IsNot Nothing Then
