@@ -318,6 +318,8 @@ Public Class OutlookAddinTests
             zeta.HomeAddressStreet = ""
             zeta.HomeAddressCity = ""
             zeta.HomeTelephoneNumber = ""
+            zeta.BusinessAddressCountry = "Italia"
+            zeta.HomeAddressCountry = ""
             zeta.Save()
             ' An office whose Windows writes dates month first.
             Sincronizza(culture:="en-US")
@@ -325,10 +327,10 @@ Public Class OutlookAddinTests
             Dim c As Outlook.ContactItem() = Contacts()
             Assert.Equal({"Bianchi|LegalSystem", "Verdi Srl|LegalSystem", "Zeta Snc|LegalSystem"}, c.Select(Function(x) x.LastName & "|" & x.Categories))
             Assert.Equal({"0123", "Via Roma, 5", "00100", "Roma", "verdi@example.com"}, {c(1).GovernmentIDNumber, c(1).BusinessAddressStreet, c(1).BusinessAddressPostalCode, c(1).BusinessAddressCity, c(1).Email1Address})
-            Dim rows = db.Rows("SELECT Cognome, Nome, IsFisicaGiuridica, Sesso, CodiceFiscale, IndirizzoRes, NumCivicoRes, CittaRes, Note, DataNascita, EntryIdOutlook, OutlookUpdate, NumeroTel FROM Anagrafica WHERE ID_Ana <> 1 ORDER BY Cognome").Cast(Of DataRow).ToArray()
+            Dim rows = db.Rows("SELECT Cognome, Nome, IsFisicaGiuridica, Sesso, CodiceFiscale, IndirizzoRes, NumCivicoRes, CittaRes, Note, DataNascita, EntryIdOutlook, OutlookUpdate, NumeroTel, Stato FROM Anagrafica WHERE ID_Ana <> 1 ORDER BY Cognome").Cast(Of DataRow).ToArray()
             Assert.Equal({"Bianchi", "Anna", True, "F", "BNCNNA80A41L219X", "Via Po", "12", "Torino", "Cliente dellanno  scorso", #1/1/1900#, c(0).EntryID}, rows(0).ItemArray.Take(11))
             Assert.Equal(c(1).EntryID, rows(1)("EntryIdOutlook"))
-            Assert.Equal({"Zeta Snc", False, "Corso Francia", "3", "Torino", "011 555"}, {rows(2)("Cognome"), rows(2)("IsFisicaGiuridica"), rows(2)("IndirizzoRes"), rows(2)("NumCivicoRes"), rows(2)("CittaRes"), rows(2)("NumeroTel")})
+            Assert.Equal({"Zeta Snc", False, "Corso Francia", "3", "Torino", "011 555", "Italia"}, {rows(2)("Cognome"), rows(2)("IsFisicaGiuridica"), rows(2)("IndirizzoRes"), rows(2)("NumCivicoRes"), rows(2)("CittaRes"), rows(2)("NumeroTel"), rows(2)("Stato")})
             Assert.True(rows.All(Function(r) CDate(r("OutlookUpdate")) > Now.AddMinutes(-1)))
             Assert.Equal("0", Registry.GetValue(Forum32.Key & "\Startup", "FiltraOutlook", ""))
         End Using

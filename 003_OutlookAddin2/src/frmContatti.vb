@@ -430,6 +430,7 @@ Public Class frmContatti
 
                 If .Language IsNot Nothing Then strNazionalita = Dopap(.Language)
                 If .HomeAddressCountry IsNot Nothing Then strStato = Dopap(.HomeAddressCountry)
+                If bIsFisicaGiuridica = False AndAlso .BusinessAddressCountry IsNot Nothing Then strStato = Dopap(.BusinessAddressCountry)
                 If .Email1Address IsNot Nothing Then strEmail = Dopap(.Email1Address)
 
                 strDataUpdate = "#" & Format(Now, "MM/dd/yyyy HH:mm:ss").ToString & "#"
