@@ -187,6 +187,9 @@ Public Class LegalNotesTests
                        Dim f As frmMain = Open()
                        Form("Udienza rinviata", Today.AddHours(12))
                        DoubleClick(f, "Udienza")
+                       ' Another user adds an alarm just after this form's insert, before the new row learns its ID.
+                       Dim adapter As SqlClient.SqlDataAdapter = GetType(frmMain).GetField("AllarmiDAdapter", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+                       AddHandler adapter.InsertCommand.StatementCompleted, Sub() Alarm(db, 2, "Altro utente", Today.AddHours(16))
                        ' A double-click on the user's line adds an appointment for that user, from the view's start.
                        Form("Nuovo appuntamento", Today.AddHours(15), seen)
                        DoubleClick(f, "avv")

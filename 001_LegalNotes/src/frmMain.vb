@@ -58,8 +58,9 @@ Public Class frmMain
 
 
     ''' <summary>
-    ''' After an insert, reads the table's current identity on the same connection and writes it
-    ''' into ID_Allarme. Later updates or deletes of that row then target the right record.
+    ''' After an insert, reads the identity that this connection's insert made (@@IDENTITY, not the
+    ''' table-wide IDENT_CURRENT, which may be another user's newer row) and writes it into
+    ''' ID_Allarme. Later updates or deletes of that row then target the right record.
     ''' </summary>
     Private Sub AllarmiDAdapter_RowUpdated(ByVal sender As Object, ByVal e As System.Data.SqlClient.SqlRowUpdatedEventArgs)
         ' In the case of an insert, 
@@ -70,7 +71,7 @@ Public Class frmMain
             ' Get the new ID and add it to the DataRow.
             Dim newID As Integer = 0
             Using idCmd As New SqlCommand( _
-                "SELECT IDENT_CURRENT('Allarmi')", dbConn)
+                "SELECT @@IDENTITY", dbConn)
                 newID = Convert.ToInt32(idCmd.ExecuteScalar)
             End Using
             e.Row("ID_Allarme") = newID
