@@ -153,10 +153,10 @@ Public Class LegalNotesTests
         End Using
     End Sub
 
-    ''' <summary>The user double-clicks the list's line of a user, or of an appointment by its subject.</summary>
+    ''' <summary>The user double-clicks the list's line of a user, or of an appointment by its subject (followed by its reminder's time, if any).</summary>
     Private Shared Sub DoubleClick(ByVal f As frmMain, ByVal szLine As String)
         Dim lst As ListBox = f.SchedulerControl1.Controls("lstAppointments")
-        Dim r As Drawing.Rectangle = lst.GetItemRectangle(lst.Items.Cast(Of String).ToList().FindIndex(Function(l) l = szLine OrElse l.EndsWith("  " & szLine)))
+        Dim r As Drawing.Rectangle = lst.GetItemRectangle(lst.Items.Cast(Of String).ToList().FindIndex(Function(l) l = szLine OrElse l.EndsWith("  " & szLine) OrElse l.Contains("  " & szLine & "  [")))
         GetType(Control).GetMethod("OnMouseDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lst, {New MouseEventArgs(MouseButtons.Left, 2, r.X + 2, r.Y + 2, 0)})
         Ui.Pump()
     End Sub
@@ -210,19 +210,44 @@ Public Class LegalNotesTests
         End Using
     End Sub
 
+    ''' <summary>Another user has changed the alarm since it was loaded: the user's edit is refused, and that is logged and shown.</summary>
+    <Fact>
+    Public Sub ConflictingEditIsLoggedAndShown()
+        Using db As New Forum32
+            Dim id As Integer = Alarm(db, User(db), "Udienza", Today.AddHours(10))
+            Ui.Run(Sub()
+                       Dim f As frmMain = Open()
+                       db.Sql("UPDATE Allarmi SET Location='Aula 3' WHERE ID_Allarme=@p0", id)
+                       Form("Udienza rinviata")
+                       DoubleClick(f, "Udienza")
+                   End Sub)
+            ' The list's form sets subject, start and end one by one: each save is refused.
+            Assert.NotEmpty(Ui.Messages)
+            Assert.StartsWith("Concurrency violation", Ui.Messages(0))
+            Assert.Contains("OnApptChangedInsertedDeleted: " & Ui.Messages(0), File.ReadAllText(Log))
+            Assert.Equal("Udienza", db.Sql("SELECT Oggetto FROM Allarmi WHERE ID_Allarme=@p0", id))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub DueReminderMailsTheUserAndMarksTheAlarmSent()
         Using db As New Forum32
             SmtpServer(db, True)
             Dim id As Integer = Alarm(db, User(db), "Scadenza ricorso", Now.AddMinutes(30), "1h", sendMail:=True)
             Ui.Run(Sub()
-                       Open()
+                       Dim f As frmMain = Open()
                        For i As Integer = 1 To 50
                            If Mails().Length > 0 Then Exit For
                            Ui.Pump(200)
                        Next
+                       ' The user then edits the alarm, and its reminder alerts again before a reload.
+                       Form("Scadenza ricorso rinviata")
+                       DoubleClick(f, "Scadenza ricorso")
+                       Apt(f, "Scadenza ricorso rinviata").Reminder.TimeBeforeStart = TimeSpan.FromHours(2)
+                       Ui.Pump(3000)
                    End Sub)
             Assert.Empty(Ui.Messages)
+            Assert.Equal("Scadenza ricorso rinviata", db.Sql("SELECT Oggetto FROM Allarmi WHERE ID_Allarme=@p0", id))
             Dim msg As String = Mails().Single()
             Assert.Contains("From: studio@studio.test", msg)
             Assert.Contains("To: avv@studio.test", msg)

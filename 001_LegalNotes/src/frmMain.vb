@@ -81,9 +81,13 @@ Public Class frmMain
 
     Private Sub OnApptChangedInsertedDeleted(ByVal sender As Object, ByVal e As DevExpress.XtraScheduler.PersistentObjectsEventArgs) Handles SchedulerStorage1.AppointmentsChanged, SchedulerStorage1.AppointmentsInserted, SchedulerStorage1.AppointmentsDeleted
         ' With this set, a failing row only gets a RowError and the remaining changed rows are
-        ' still sent.
+        ' still sent. Each RowError is then logged and shown, so a refused edit is not lost unseen.
         AllarmiDAdapter.ContinueUpdateOnError = True
         AllarmiDAdapter.Update(AllarmiDataset.Tables("Allarmi"))
+        For Each r As DataRow In AllarmiDataset.Tables("Allarmi").GetErrors()
+            CreaLogFile("OnApptChangedInsertedDeleted: " & r.RowError)
+            MessageBox.Show(r.RowError)
+        Next
     End Sub
 
     ''' <summary>
@@ -260,12 +264,16 @@ Public Class frmMain
                                         ' returns True. A failed send stays unsent and is tried
                                         ' again on the next alert.
                                         If SendEmailMessage(SMTPMail("MailAddress"), szEmail, app.Row("Oggetto").ToString, app.Row("Descrizione").ToString, "") = True Then
+                                            ' The loaded row is marked and saved first, so that a
+                                            ' later alert does not send the mail again and a later
+                                            ' edit of the row still matches the database.
+                                            app.Row("IsInviato") = True
+                                            OnApptChangedInsertedDeleted(Me, Nothing)
                                             cmdSegnalazione.CommandText = "UPDATE Allarmi SET IsInviato=1  WHERE id_Allarme=@IDAllarme"
                                             cmdSegnalazione.Parameters.Clear()
                                             cmdSegnalazione.Parameters.AddWithValue("@IDAllarme", app.Row("Id_Allarme"))
-                                            ' Only the database row changes here. The IsInviato
-                                            ' value in the loaded dataset stays False until the
-                                            ' next reload.
+                                            ' This marks the database row also when the save
+                                            ' above was refused.
                                             Dim Result = cmdSegnalazione.ExecuteScalar
 
                                         End If
