@@ -41,7 +41,7 @@ Module Main
         ' True opens in append mode, so earlier entries are kept and the file is created if
         ' missing.
         Dim x As System.IO.StreamWriter = New System.IO.StreamWriter(file.FullName, True)
-        mText = Date.Now.ToString("dd/MM/yyyy hh.mm.ss")
+        mText = Date.Now.ToString("dd/MM/yyyy HH.mm.ss")
         x.WriteLine(mText)
         x.WriteLine(err_message)
         x.WriteLine("*********************************************************")

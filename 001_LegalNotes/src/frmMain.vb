@@ -346,6 +346,8 @@ Public Class frmMain
             End If
 
             SMTPInstance.Send(SendMailMessage)
+            SMTPInstance.Dispose()
+            SendMailMessage.Dispose()
 
             Return True
 
