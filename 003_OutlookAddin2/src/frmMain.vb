@@ -215,9 +215,10 @@ Public Class frmMain
                     .HotTrackItems = True
                     .TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard
                     .AllowNullInput = DefaultBoolean.False
-                    ' AutoSearchColumnIndex is a position in the Columns list built above, so
-                    ' reordering the Add calls changes which column is searched.
-                    .AutoSearchColumnIndex = 6
+                    ' AutoSearchColumnIndex is a position among the visible columns built above
+                    ' (Posizione, Cliente, Controparte, Oggetto), so reordering the Add calls or
+                    ' hiding a column changes which column is searched.
+                    .AutoSearchColumnIndex = 1
                     .ImmediatePopup = False
                     .EndUpdate()
                 End With
@@ -256,7 +257,7 @@ Public Class frmMain
                     .HotTrackItems = True
                     .TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard
                     .AllowNullInput = DefaultBoolean.False
-                    .AutoSearchColumnIndex = 7
+                    .AutoSearchColumnIndex = 2
                     .ImmediatePopup = False
                     .EndUpdate()
                 End With
