@@ -129,6 +129,8 @@ Public Class LexReportTests
     Public Sub PreviewFillsTheNamedTablesWritesTheSchemaAndShowsTheLayout()
         Using db As New Forum32
             Dim x As LexReport.XReport = Cliente(db)
+            ' The host reads back lower indexes; the entries above them stay.
+            Assert.Equal(New Object() {"", "SELECT * FROM dbo.Anagrafica WHERE ID_Ana <> 1", "Q_Anagrafica"}, {x.NomeReport(0), x.Query(0), x.NomeDataset(0)})
             Ui.Run(Sub()
                        x.Preview(False)
                        Dim f As Form = Anteprime().Single()
@@ -275,6 +277,7 @@ Public Class LexReportTests
             Layout(db, "XFASCPRA.repx", "Q_Pratica", "INTESTATARIO", "ALTRI_DATI", "ALTRI_DATI2")
             Layout(db, "XPRIVACY.repx", "Q_Anagrafica")
             Dim x As LexReport.XReport = Host(db, "FascicoloPratica", {"", "XFASCPRA.repx", "XPRIVACY.repx"}, {"SELECT * FROM dbo.Pratica WHERE ID_Pra <> 1", "SELECT * FROM dbo.Anagrafica WHERE ID_Ana <> 1"}, {"Q_Pratica", "Q_Anagrafica"}, {"", "SingoloInt = False", "Avv. Rossi", "Milano", szPrivacy}, {"", "[Cognome] = 'Verdi'"})
+            Assert.Equal(New Object() {"", ""}, {x.Param(0), x.Filtro(0)})
             Stampe(x, Sub(f) f.cmdAnteprima.PerformClick(),
                    Sub()
                        Dim v As List(Of Form) = Anteprime()

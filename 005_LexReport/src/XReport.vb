@@ -35,9 +35,9 @@ Public Class XReport
     End Sub
     Default Public Property NomeReport(ByVal i As Integer) As Object
         Get
-            ' Reading or writing index i resizes the array to upper bound i, so touching a lower
-            ' index drops every higher entry. Set the indexes in ascending order.
-            ReDim Preserve szNomeReport(i)
+            ' Writing index i resizes the array to upper bound i, so setting a lower index drops
+            ' every higher entry. Set the indexes in ascending order.
+            If szNomeReport Is Nothing OrElse i > UBound(szNomeReport) Then Return Nothing
             Return szNomeReport(i)
         End Get
 
@@ -127,7 +127,7 @@ Public Class XReport
         Get
             ' The last index set becomes UBound(szQuery), which fixes how many queries ModGenerale
             ' runs. NomeDataset needs a name at every one of those indexes.
-            ReDim Preserve szQuery(i)
+            If szQuery Is Nothing OrElse i > UBound(szQuery) Then Return Nothing
             Return szQuery(i)
         End Get
 
@@ -154,7 +154,7 @@ Public Class XReport
 
     Public Property Param(ByVal i As Integer) As Object
         Get
-            ReDim Preserve szParam(i)
+            If szParam Is Nothing OrElse i > UBound(szParam) Then Return Nothing
             Return szParam(i)
         End Get
 
@@ -168,7 +168,7 @@ Public Class XReport
 
     Public Property Filtro(ByVal i As Integer) As Object
         Get
-            ReDim Preserve szFiltro(i)
+            If szFiltro Is Nothing OrElse i > UBound(szFiltro) Then Return Nothing
             Return szFiltro(i)
         End Get
 
@@ -181,7 +181,7 @@ Public Class XReport
 
     Public Property NomeDataset(ByVal i As Integer) As Object
         Get
-            ReDim Preserve szNomeDataset(i)
+            If szNomeDataset Is Nothing OrElse i > UBound(szNomeDataset) Then Return Nothing
             Return szNomeDataset(i)
         End Get
 
