@@ -182,7 +182,7 @@ Public Class LexReportTests
         Using db As New Forum32
             Clienti(db)
             Layout(db, "Pratiche.repx", "X_Pratica", "Cliente", "Anno")
-            Dim x As LexReport.XReport = Host(db, "", {"", "Pratiche.repx"}, {""}, {""}, {"Cliente=Rossi", "Anno"})
+            Dim x As LexReport.XReport = Host(db, "", {"", "Pratiche.repx"}, {""}, {""}, {"Cliente=Rossi", "Anno", "Manca=1"})
             Ui.Run(Sub()
                        x.Preview(True)
                        Dim f As Form = Anteprime().Single()
@@ -202,7 +202,7 @@ Public Class LexReportTests
         Using db As New Forum32
             Clienti(db)
             Layout(db, "Pratiche.repx", "Q_Pratica", "Cliente")
-            Dim x As LexReport.XReport = Host(db, "", {"", "Pratiche"}, {""}, {""}, {"Cliente=Rossi"})
+            Dim x As LexReport.XReport = Host(db, "", {"", "Pratiche"}, {""}, {""}, {"Cliente=Rossi", "Manca=1"})
             Assert.Equal("Print", Stampa(Sub() x.Stampa(True)))
             Assert.Equal({"No printers are installed."}, Ui.Messages)
             Assert.Contains("""Q_Scadenze""", Xml(db, "Q_Default"))
@@ -248,10 +248,10 @@ Public Class LexReportTests
         End Using
     End Sub
 
-    ''' <summary>The empty report is saved by the designer as NAME.repx; the wizard's as NAME, when it closes.</summary>
+    ''' <summary>The empty report is saved by the designer as NAME.repx; the wizard's too, when it closes.</summary>
     <Theory>
     <InlineData(False, "Nuovo.repx")>
-    <InlineData(True, "Nuovo")>
+    <InlineData(True, "Nuovo.repx")>
     Public Sub CreaReportOpensANewReportInTheDesignerAndSavesIt(ByVal bWizard As Boolean, ByVal szFile As String)
         Using db As New Forum32
             Dim x As LexReport.XReport = Host(db, "", {"", "Nuovo"}, {""}, {""})

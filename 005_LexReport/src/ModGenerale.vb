@@ -183,9 +183,9 @@ Module ModGenerale
         fX.OpenReport(X)
         fX.DesignPanel.ExecCommand(DevExpress.XtraReports.UserDesigner.ReportCommand.NewReportWizard)
         szPathReport = XReport.szPercorsoReport
-        ' The name is used as given, with no ".repx" added, and the layout is saved as soon as the
-        ' wizard command returns.
-        fX.DesignPanel.Report.SaveLayout(szPathReport & XReport.szNomeReport(1))
+        ' ".repx" is added as the loaders add it, and the layout is saved as soon as the wizard
+        ' command returns.
+        fX.DesignPanel.Report.SaveLayout(szPathReport & Replace(XReport.szNomeReport(1), ".repx", "") & ".repx")
         X = Nothing
         fX = Nothing
 
@@ -313,8 +313,8 @@ Module ModGenerale
                     If InStr(XReport.szParam(i), "=") > 0 Then
                         pParam = Microsoft.VisualBasic.Left(XReport.szParam(i), InStr(XReport.szParam(i), "=") - 1)
                         pValore = Microsoft.VisualBasic.Mid(XReport.szParam(i), InStr(XReport.szParam(i), "=") + 1)
-                        ' A report with no parameters ignores every entry.
-                        If X.Parameters.Count > 0 Then
+                        ' An entry naming a parameter the report lacks is ignored.
+                        If X.Parameters.Item(pParam) IsNot Nothing Then
                             X.Parameters.Item(pParam).Value = pValore
                         End If
                     End If
@@ -477,7 +477,7 @@ Module ModGenerale
                 If InStr(XReport.szParam(i), "=") > 0 Then
                     pParam = Microsoft.VisualBasic.Left(XReport.szParam(i), InStr(XReport.szParam(i), "=") - 1)
                     pValore = Microsoft.VisualBasic.Mid(XReport.szParam(i), InStr(XReport.szParam(i), "=") + 1)
-                    X.Parameters.Item(pParam).Value = pValore
+                    If X.Parameters.Item(pParam) IsNot Nothing Then X.Parameters.Item(pParam).Value = pValore
                 End If
             Next
             ' Values come only from szParam, and the user is not asked for them.
