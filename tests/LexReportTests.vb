@@ -80,13 +80,13 @@ Public Class LexReportTests
         Return szTabelle
     End Function
 
-    ''' <summary>Answers a save dialog as a user does: file type (1-based), full file name, Save.</summary>
+    ''' <summary>Answers a save dialog as a user does: file type (1-based), full file name, Save; Cancel when szFile is Nothing.</summary>
     Private Shared Sub Salva(d As Form, szFile As String, iTipo As Integer)
         Dim dlg As Object = d.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d)
         Dim campo = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg)
         DirectCast(campo("fileTypeComboBox"), ComboBox).SelectedIndex = iTipo - 1
         DirectCast(campo("fileNameComboBox"), ComboBox).Text = szFile
-        DirectCast(campo("openSaveButton"), Button).PerformClick()
+        DirectCast(campo(If(szFile Is Nothing, "cancelButton", "openSaveButton")), Button).PerformClick()
     End Sub
 
     ''' <summary>StampaReport with the given buttons pressed on frmStampe; check runs after it returns.</summary>
@@ -360,6 +360,23 @@ Public Class LexReportTests
             Assert.Equal("Codice_Sca,Codice_Pra,idresponsabile,Scadenza,IsUdienza,Data_Start,Data_End,Data_Rinvio", File.ReadLines(szFile & "1.csv").First())
             Assert.Equal(nFile, Directory.GetFiles(db.Folder, "export*.csv").Length)
             Assert.Equal("2,2,,Deposito,False,,,", File.ReadAllLines(szFile & nFile & ".csv").Last())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StampeEsportaCancelledWritesNoFile()
+        Using db As New Forum32
+            Layout(db, "XFATTURA.repx", "Q_Fattura", "DICITURA2008", "INSERISCIDICITURASCONTO", "INTESTATARIO", "MODPAGAMENTO")
+            Dim x As LexReport.XReport = Host(db, "Fattura", {"", "XFATTURA.repx"}, {"", "SELECT * FROM dbo.Fatture"}, {"", "Q_Fattura"}, {"", "", "", "", ""}, {"", ""})
+            Stampe(x, Sub(f)
+                          Ui.OnShown(Of Form)(Sub(d) Salva(d, Nothing, 1))
+                          f.cmdExport.PerformClick()
+                          f.cmdEsci.PerformClick()
+                      End Sub)
+            Dim bScritto As Boolean = File.Exists("XFATTURA.repx")
+            File.Delete("XFATTURA.repx")
+            Assert.Empty(Ui.Messages)
+            Assert.False(bScritto)
         End Using
     End Sub
 

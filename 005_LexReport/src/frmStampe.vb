@@ -125,36 +125,37 @@ Public Class frmStampe
                 SaveFileDialog1.InitialDirectory = szPathExe
                 SaveFileDialog1.Filter = _
                 "Documento PDF (*.pdf)|*.pdf|Documento RTF (*.rtf)|*.rtf|Documento HTML (*.html)|*.html|Documento MHT (*.mht)|*.mht|Documento XLS (*.xls)|*.xls|Documento XLSX (*.xlsx)|*.xlsx|Documento CSV (*.csv)|*.csv|Documento di Testo (*.txt)|*.txt|Immagine Bitmap (*.bmp)|*.bmp"
-                SaveFileDialog1.ShowDialog()
-                szPathFile = SaveFileDialog1.FileName
-                ' FilterIndex is 1-based and follows the order of the pairs in the Filter string
-                ' above: 1 is PDF and 9 is BMP. Adding or reordering a format means changing the
-                ' filter text and these cases together.
-                Select Case SaveFileDialog1.FilterIndex
-                    Case 1
-                        r.ExportToPdf(szPathFile)
-                    Case 2
-                        r.ExportToRtf(szPathFile)
-                    Case 3
-                        r.ExportToHtml(szPathFile)
-                    Case 4
-                        r.ExportToMht(szPathFile)
-                    Case 5
-                        r.ExportToXls(szPathFile)
-                    Case 6
-                        r.ExportToXlsx(szPathFile)
-                    Case 7
-                        r.ExportToCsv(szPathFile)
-                    Case 8
-                        r.ExportToText(szPathFile)
-                    Case 9
-                        ' The resolution is set only for the image export, just before it is used;
-                        ' the other formats keep the report's own options.
-                        r.ExportOptions.Image.Resolution = 96
-                        r.ExportToImage(szPathFile)
-                End Select
-                ' Opens the written file with the program Windows associates with its extension.
-                Process.Start(szPathFile)
+                If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+                    szPathFile = SaveFileDialog1.FileName
+                    ' FilterIndex is 1-based and follows the order of the pairs in the Filter string
+                    ' above: 1 is PDF and 9 is BMP. Adding or reordering a format means changing the
+                    ' filter text and these cases together.
+                    Select Case SaveFileDialog1.FilterIndex
+                        Case 1
+                            r.ExportToPdf(szPathFile)
+                        Case 2
+                            r.ExportToRtf(szPathFile)
+                        Case 3
+                            r.ExportToHtml(szPathFile)
+                        Case 4
+                            r.ExportToMht(szPathFile)
+                        Case 5
+                            r.ExportToXls(szPathFile)
+                        Case 6
+                            r.ExportToXlsx(szPathFile)
+                        Case 7
+                            r.ExportToCsv(szPathFile)
+                        Case 8
+                            r.ExportToText(szPathFile)
+                        Case 9
+                            ' The resolution is set only for the image export, just before it is used;
+                            ' the other formats keep the report's own options.
+                            r.ExportOptions.Image.Resolution = 96
+                            r.ExportToImage(szPathFile)
+                    End Select
+                    ' Opens the written file with the program Windows associates with its extension.
+                    Process.Start(szPathFile)
+                End If
             End If
 
             Ds = Nothing
@@ -188,30 +189,31 @@ Public Class frmStampe
                     SaveFileDialog1.InitialDirectory = szPathExe
                     SaveFileDialog1.Filter = _
                     "Documento PDF (*.pdf)|*.pdf|Documento RTF (*.rtf)|*.rtf|Documento HTML (*.html)|*.html|Documento MHT (*.mht)|*.mht|Documento XLS (*.xls)|*.xls|Documento XLSX (*.xlsx)|*.xlsx|Documento CSV (*.csv)|*.csv|Documento di Testo (*.txt)|*.txt|Immagine Bitmap (*.bmp)|*.bmp"
-                    SaveFileDialog1.ShowDialog()
-                    szPathFile = SaveFileDialog1.FileName
-                    Select Case SaveFileDialog1.FilterIndex
-                        Case 1
-                            r.ExportToPdf(szPathFile)
-                        Case 2
-                            r.ExportToRtf(szPathFile)
-                        Case 3
-                            r.ExportToHtml(szPathFile)
-                        Case 4
-                            r.ExportToMht(szPathFile)
-                        Case 5
-                            r.ExportToXls(szPathFile)
-                        Case 6
-                            r.ExportToXlsx(szPathFile)
-                        Case 7
-                            r.ExportToCsv(szPathFile)
-                        Case 8
-                            r.ExportToText(szPathFile)
-                        Case 9
-                            r.ExportOptions.Image.Resolution = 96
-                            r.ExportToImage(szPathFile)
-                    End Select
-                    Process.Start(szPathFile)
+                    If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+                        szPathFile = SaveFileDialog1.FileName
+                        Select Case SaveFileDialog1.FilterIndex
+                            Case 1
+                                r.ExportToPdf(szPathFile)
+                            Case 2
+                                r.ExportToRtf(szPathFile)
+                            Case 3
+                                r.ExportToHtml(szPathFile)
+                            Case 4
+                                r.ExportToMht(szPathFile)
+                            Case 5
+                                r.ExportToXls(szPathFile)
+                            Case 6
+                                r.ExportToXlsx(szPathFile)
+                            Case 7
+                                r.ExportToCsv(szPathFile)
+                            Case 8
+                                r.ExportToText(szPathFile)
+                            Case 9
+                                r.ExportOptions.Image.Resolution = 96
+                                r.ExportToImage(szPathFile)
+                        End Select
+                        Process.Start(szPathFile)
+                    End If
                 End If
                 Ds = Nothing
             End If
@@ -326,31 +328,32 @@ Public Class frmStampe
                     SaveFileDialog1.InitialDirectory = szPathExe
                     SaveFileDialog1.Filter = _
                     "Documento PDF (*.pdf)|*.pdf|Documento RTF (*.rtf)|*.rtf|Documento HTML (*.html)|*.html|Documento MHT (*.mht)|*.mht|Documento XLS (*.xls)|*.xls|Documento XLSX (*.xlsx)|*.xlsx|Documento CSV (*.csv)|*.csv|Documento di Testo (*.txt)|*.txt|Immagine Bitmap (*.bmp)|*.bmp"
-                    SaveFileDialog1.ShowDialog()
+                    If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
 
-                    szPathFile = SaveFileDialog1.FileName
-                    Select Case SaveFileDialog1.FilterIndex
-                        Case 1
-                            r.ExportToPdf(szPathFile)
-                        Case 2
-                            r.ExportToRtf(szPathFile)
-                        Case 3
-                            r.ExportToHtml(szPathFile)
-                        Case 4
-                            r.ExportToMht(szPathFile)
-                        Case 5
-                            r.ExportToXls(szPathFile)
-                        Case 6
-                            r.ExportToXlsx(szPathFile)
-                        Case 7
-                            r.ExportToCsv(szPathFile)
-                        Case 8
-                            r.ExportToText(szPathFile)
-                        Case 9
-                            r.ExportOptions.Image.Resolution = 96
-                            r.ExportToImage(szPathFile)
-                    End Select
-                    Process.Start(szPathFile)
+                        szPathFile = SaveFileDialog1.FileName
+                        Select Case SaveFileDialog1.FilterIndex
+                            Case 1
+                                r.ExportToPdf(szPathFile)
+                            Case 2
+                                r.ExportToRtf(szPathFile)
+                            Case 3
+                                r.ExportToHtml(szPathFile)
+                            Case 4
+                                r.ExportToMht(szPathFile)
+                            Case 5
+                                r.ExportToXls(szPathFile)
+                            Case 6
+                                r.ExportToXlsx(szPathFile)
+                            Case 7
+                                r.ExportToCsv(szPathFile)
+                            Case 8
+                                r.ExportToText(szPathFile)
+                            Case 9
+                                r.ExportOptions.Image.Resolution = 96
+                                r.ExportToImage(szPathFile)
+                        End Select
+                        Process.Start(szPathFile)
+                    End If
                 End If
                 Ds = Nothing
             End If
@@ -436,30 +439,31 @@ Public Class frmStampe
                     SaveFileDialog1.InitialDirectory = szPathExe
                     SaveFileDialog1.Filter = _
                     "Documento PDF (*.pdf)|*.pdf|Documento RTF (*.rtf)|*.rtf|Documento HTML (*.html)|*.html|Documento MHT (*.mht)|*.mht|Documento XLS (*.xls)|*.xls|Documento XLSX (*.xlsx)|*.xlsx|Documento CSV (*.csv)|*.csv|Documento di Testo (*.txt)|*.txt|Immagine Bitmap (*.bmp)|*.bmp"
-                    SaveFileDialog1.ShowDialog()
-                    szPathFile = SaveFileDialog1.FileName
-                    Select Case SaveFileDialog1.FilterIndex
-                        Case 1
-                            r.ExportToPdf(szPathFile)
-                        Case 2
-                            r.ExportToRtf(szPathFile)
-                        Case 3
-                            r.ExportToHtml(szPathFile)
-                        Case 4
-                            r.ExportToMht(szPathFile)
-                        Case 5
-                            r.ExportToXls(szPathFile)
-                        Case 6
-                            r.ExportToXlsx(szPathFile)
-                        Case 7
-                            r.ExportToCsv(szPathFile)
-                        Case 8
-                            r.ExportToText(szPathFile)
-                        Case 9
-                            r.ExportOptions.Image.Resolution = 96
-                            r.ExportToImage(szPathFile)
-                    End Select
-                    Process.Start(szPathFile)
+                    If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+                        szPathFile = SaveFileDialog1.FileName
+                        Select Case SaveFileDialog1.FilterIndex
+                            Case 1
+                                r.ExportToPdf(szPathFile)
+                            Case 2
+                                r.ExportToRtf(szPathFile)
+                            Case 3
+                                r.ExportToHtml(szPathFile)
+                            Case 4
+                                r.ExportToMht(szPathFile)
+                            Case 5
+                                r.ExportToXls(szPathFile)
+                            Case 6
+                                r.ExportToXlsx(szPathFile)
+                            Case 7
+                                r.ExportToCsv(szPathFile)
+                            Case 8
+                                r.ExportToText(szPathFile)
+                            Case 9
+                                r.ExportOptions.Image.Resolution = 96
+                                r.ExportToImage(szPathFile)
+                        End Select
+                        Process.Start(szPathFile)
+                    End If
                 End If
                 Ds = Nothing
             End If
@@ -508,31 +512,32 @@ Public Class frmStampe
                     SaveFileDialog1.InitialDirectory = szPathExe
                     SaveFileDialog1.Filter = _
                     "Documento PDF (*.pdf)|*.pdf|Documento RTF (*.rtf)|*.rtf|Documento HTML (*.html)|*.html|Documento MHT (*.mht)|*.mht|Documento XLS (*.xls)|*.xls|Documento XLSX (*.xlsx)|*.xlsx|Documento CSV (*.csv)|*.csv|Documento di Testo (*.txt)|*.txt|Immagine Bitmap (*.bmp)|*.bmp"
-                    SaveFileDialog1.ShowDialog()
+                    If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
 
-                    szPathFile = SaveFileDialog1.FileName
-                    Select Case SaveFileDialog1.FilterIndex
-                        Case 1
-                            r.ExportToPdf(szPathFile)
-                        Case 2
-                            r.ExportToRtf(szPathFile)
-                        Case 3
-                            r.ExportToHtml(szPathFile)
-                        Case 4
-                            r.ExportToMht(szPathFile)
-                        Case 5
-                            r.ExportToXls(szPathFile)
-                        Case 6
-                            r.ExportToXlsx(szPathFile)
-                        Case 7
-                            r.ExportToCsv(szPathFile)
-                        Case 8
-                            r.ExportToText(szPathFile)
-                        Case 9
-                            r.ExportOptions.Image.Resolution = 96
-                            r.ExportToImage(szPathFile)
-                    End Select
-                    Process.Start(szPathFile)
+                        szPathFile = SaveFileDialog1.FileName
+                        Select Case SaveFileDialog1.FilterIndex
+                            Case 1
+                                r.ExportToPdf(szPathFile)
+                            Case 2
+                                r.ExportToRtf(szPathFile)
+                            Case 3
+                                r.ExportToHtml(szPathFile)
+                            Case 4
+                                r.ExportToMht(szPathFile)
+                            Case 5
+                                r.ExportToXls(szPathFile)
+                            Case 6
+                                r.ExportToXlsx(szPathFile)
+                            Case 7
+                                r.ExportToCsv(szPathFile)
+                            Case 8
+                                r.ExportToText(szPathFile)
+                            Case 9
+                                r.ExportOptions.Image.Resolution = 96
+                                r.ExportToImage(szPathFile)
+                        End Select
+                        Process.Start(szPathFile)
+                    End If
                 End If
                 Ds = Nothing
             End If
@@ -577,30 +582,31 @@ Public Class frmStampe
                     SaveFileDialog1.InitialDirectory = szPathExe
                     SaveFileDialog1.Filter = _
                     "Documento PDF (*.pdf)|*.pdf|Documento RTF (*.rtf)|*.rtf|Documento HTML (*.html)|*.html|Documento MHT (*.mht)|*.mht|Documento XLS (*.xls)|*.xls|Documento XLSX (*.xlsx)|*.xlsx|Documento CSV (*.csv)|*.csv|Documento di Testo (*.txt)|*.txt|Immagine Bitmap (*.bmp)|*.bmp"
-                    SaveFileDialog1.ShowDialog()
-                    szPathFile = SaveFileDialog1.FileName
-                    Select Case SaveFileDialog1.FilterIndex
-                        Case 1
-                            r.ExportToPdf(szPathFile)
-                        Case 2
-                            r.ExportToRtf(szPathFile)
-                        Case 3
-                            r.ExportToHtml(szPathFile)
-                        Case 4
-                            r.ExportToMht(szPathFile)
-                        Case 5
-                            r.ExportToXls(szPathFile)
-                        Case 6
-                            r.ExportToXlsx(szPathFile)
-                        Case 7
-                            r.ExportToCsv(szPathFile)
-                        Case 8
-                            r.ExportToText(szPathFile)
-                        Case 9
-                            r.ExportOptions.Image.Resolution = 96
-                            r.ExportToImage(szPathFile)
-                    End Select
-                    Process.Start(szPathFile)
+                    If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+                        szPathFile = SaveFileDialog1.FileName
+                        Select Case SaveFileDialog1.FilterIndex
+                            Case 1
+                                r.ExportToPdf(szPathFile)
+                            Case 2
+                                r.ExportToRtf(szPathFile)
+                            Case 3
+                                r.ExportToHtml(szPathFile)
+                            Case 4
+                                r.ExportToMht(szPathFile)
+                            Case 5
+                                r.ExportToXls(szPathFile)
+                            Case 6
+                                r.ExportToXlsx(szPathFile)
+                            Case 7
+                                r.ExportToCsv(szPathFile)
+                            Case 8
+                                r.ExportToText(szPathFile)
+                            Case 9
+                                r.ExportOptions.Image.Resolution = 96
+                                r.ExportToImage(szPathFile)
+                        End Select
+                        Process.Start(szPathFile)
+                    End If
                 End If
             End If
             ListSql = Nothing
@@ -700,30 +706,31 @@ Public Class frmStampe
                 SaveFileDialog1.InitialDirectory = szPathExe
                 SaveFileDialog1.Filter = _
                 "Documento PDF (*.pdf)|*.pdf|Documento RTF (*.rtf)|*.rtf|Documento HTML (*.html)|*.html|Documento MHT (*.mht)|*.mht|Documento XLS (*.xls)|*.xls|Documento XLSX (*.xlsx)|*.xlsx|Documento CSV (*.csv)|*.csv|Documento di Testo (*.txt)|*.txt|Immagine Bitmap (*.bmp)|*.bmp"
-                SaveFileDialog1.ShowDialog()
-                szPathFile = SaveFileDialog1.FileName
-                Select Case SaveFileDialog1.FilterIndex
-                    Case 1
-                        r.ExportToPdf(szPathFile)
-                    Case 2
-                        r.ExportToRtf(szPathFile)
-                    Case 3
-                        r.ExportToHtml(szPathFile)
-                    Case 4
-                        r.ExportToMht(szPathFile)
-                    Case 5
-                        r.ExportToXls(szPathFile)
-                    Case 6
-                        r.ExportToXlsx(szPathFile)
-                    Case 7
-                        r.ExportToCsv(szPathFile)
-                    Case 8
-                        r.ExportToText(szPathFile)
-                    Case 9
-                        r.ExportOptions.Image.Resolution = 96
-                        r.ExportToImage(szPathFile)
-                End Select
-                Process.Start(szPathFile)
+                If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+                    szPathFile = SaveFileDialog1.FileName
+                    Select Case SaveFileDialog1.FilterIndex
+                        Case 1
+                            r.ExportToPdf(szPathFile)
+                        Case 2
+                            r.ExportToRtf(szPathFile)
+                        Case 3
+                            r.ExportToHtml(szPathFile)
+                        Case 4
+                            r.ExportToMht(szPathFile)
+                        Case 5
+                            r.ExportToXls(szPathFile)
+                        Case 6
+                            r.ExportToXlsx(szPathFile)
+                        Case 7
+                            r.ExportToCsv(szPathFile)
+                        Case 8
+                            r.ExportToText(szPathFile)
+                        Case 9
+                            r.ExportOptions.Image.Resolution = 96
+                            r.ExportToImage(szPathFile)
+                    End Select
+                    Process.Start(szPathFile)
+                End If
             End If
             ListSql = Nothing
             Me.Cursor = Cursors.Default
