@@ -13,19 +13,19 @@ Public Class frmGoogle
             ' Each part is added only when not empty and ends with ",+", so missing parts leave no
             ' gap; the postal code comes last, without a separator.
             If szIndirizzo <> String.Empty Then
-                szTempInd = szIndirizzo.Replace(" ", "+") + " " + szNumCiv
+                szTempInd = Uri.EscapeDataString(szIndirizzo + " " + szNumCiv)
                 builder.Append(szTempInd + ",+")
             End If
             If szCitta <> String.Empty Then
-                szTempCity = szCitta.Replace(" ", "+")
+                szTempCity = Uri.EscapeDataString(szCitta)
                 builder.Append(szTempCity + ",+")
             End If
             If szState <> String.Empty Then
-                szTempState = szState.Replace(" ", "+")
+                szTempState = Uri.EscapeDataString(szState)
                 builder.Append(szTempState + ",+")
             End If
             If szCapCode <> String.Empty Then
-                szTempCodCap = szCapCode.ToString
+                szTempCodCap = Uri.EscapeDataString(szCapCode.ToString)
                 builder.Append(szTempCodCap)
             End If
             WebBrowser1.Navigate(builder.ToString())
