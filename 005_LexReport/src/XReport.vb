@@ -96,6 +96,7 @@ Public Class XReport
         Avvio()
 
         frmPrint.ShowDialog()
+        frmPrint.Dispose()
 
     End Sub
 
@@ -121,6 +122,7 @@ Public Class XReport
         lId_Rep = lid_Report
         Avvio()
         frmDataMember.ShowDialog()
+        frmDataMember.Dispose()
 
     End Sub
     Public Property Query(ByVal i As Integer) As Object

@@ -53,7 +53,7 @@ Public Class frmDataMember
                 strTabella = cdr(2)
                 ' Only views whose name starts with "X_" are offered. Column 2 of
                 ' INFORMATION_SCHEMA.VIEWS is TABLE_NAME.
-                If strTabella.Substring(0, 2) = "X_" Then
+                If strTabella.StartsWith("X_") Then
                     cmbVista.Items.Add(cdr(2))
                 End If
             Loop
@@ -160,7 +160,7 @@ Public Class frmDataMember
                 Cmd2.Connection = conn2
 
                 ' sp_helptext returns the view definition split over several rows. Text from the
-                ' first row containing "SELECT" (case-sensitive match) onward is joined, which
+                ' first row containing "SELECT" (in any case) onward is joined, which
                 ' drops the CREATE VIEW header. The SELECT is then run on its own so the column
                 ' names can be read from the resulting schema.
                 cmd.CommandText = "EXEC sp_helptext @NomeVista"
@@ -168,8 +168,8 @@ Public Class frmDataMember
                 cdr = cmd.ExecuteReader
                 Do While cdr.Read
                     If bTrovato = False Then
-                        If InStr(1, cdr(0), "SELECT") > 0 Then
-                            strCampi = Mid(cdr(0), InStr(1, cdr(0), "SELECT"))
+                        If InStr(1, cdr(0), "SELECT", CompareMethod.Text) > 0 Then
+                            strCampi = Mid(cdr(0), InStr(1, cdr(0), "SELECT", CompareMethod.Text))
                             bTrovato = True
                         End If
                     Else
@@ -336,6 +336,7 @@ Public Class frmDataMember
             Me.Cursor = Cursors.Default
         Catch ex As Exception
             Me.Cursor = Cursors.Default
+            MsgBox(ex.Message)
         End Try
     End Function
 
@@ -434,6 +435,7 @@ Public Class frmDataMember
             End If
         Catch ex As Exception
             Me.Cursor = Cursors.Default
+            MsgBox(ex.Message)
         End Try
     End Sub
 
