@@ -40,12 +40,12 @@ Module Main
         Dim file As System.IO.FileInfo = New System.IO.FileInfo(percorso)
         ' True opens in append mode, so earlier entries are kept and the file is created if
         ' missing.
-        Dim x As System.IO.StreamWriter = New System.IO.StreamWriter(file.FullName, True)
+        Dim writer As System.IO.StreamWriter = New System.IO.StreamWriter(file.FullName, True)
         mText = Date.Now.ToString("dd/MM/yyyy HH.mm.ss")
-        x.WriteLine(mText)
-        x.WriteLine(err_message)
-        x.WriteLine("*********************************************************")
-        x.Close()
+        writer.WriteLine(mText)
+        writer.WriteLine(err_message)
+        writer.WriteLine("*********************************************************")
+        writer.Close()
     End Sub
 
 

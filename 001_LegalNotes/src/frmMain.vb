@@ -206,7 +206,7 @@ Public Class frmMain
     ''' non-numeric text as 0, and the value must hold at least one character for Mid.
     ''' </summary>
     Private Function SettaIntervalloAllarmi(ByVal szVal As String) As TimeSpan
-        Dim nGiorniIntervallo As Integer
+        Dim nIntervallo As Integer
         Dim szTipo As String
         Dim tsTempoInterval = New TimeSpan()
 
@@ -214,17 +214,17 @@ Public Class frmMain
         szVal = Mid(szVal, 1, Len(szVal) - 1)
         Select Case szTipo
             Case "w"
-                nGiorniIntervallo = Val(szVal) * 7
-                tsTempoInterval = TimeSpan.FromDays(nGiorniIntervallo)
+                nIntervallo = Val(szVal) * 7
+                tsTempoInterval = TimeSpan.FromDays(nIntervallo)
             Case "d"
-                nGiorniIntervallo = Val(szVal)
-                tsTempoInterval = TimeSpan.FromDays(nGiorniIntervallo)
+                nIntervallo = Val(szVal)
+                tsTempoInterval = TimeSpan.FromDays(nIntervallo)
             Case "m"
-                nGiorniIntervallo = Val(szVal)
-                tsTempoInterval = TimeSpan.FromMinutes(nGiorniIntervallo)
+                nIntervallo = Val(szVal)
+                tsTempoInterval = TimeSpan.FromMinutes(nIntervallo)
             Case "h"
-                nGiorniIntervallo = Val(szVal)
-                tsTempoInterval = TimeSpan.FromHours(nGiorniIntervallo)
+                nIntervallo = Val(szVal)
+                tsTempoInterval = TimeSpan.FromHours(nIntervallo)
         End Select
 
         Return tsTempoInterval
@@ -274,7 +274,7 @@ Public Class frmMain
                                             cmdSegnalazione.Parameters.AddWithValue("@IDAllarme", app.Row("Id_Allarme"))
                                             ' This marks the database row also when the save
                                             ' above was refused.
-                                            Dim Result = cmdSegnalazione.ExecuteScalar
+                                            cmdSegnalazione.ExecuteScalar()
 
                                         End If
 
