@@ -808,7 +808,7 @@ Public Class frmMain
             dbCmd.Parameters.AddWithValue("Titolo", szTitolo)
             dbCmd.Parameters.AddWithValue("Posizione", szNewCartella)
             dbCmd.Parameters.AddWithValue("IsCartella", 1)
-            dbCmd.Parameters.AddWithValue("DataCreazione", CStr(Now.ToShortDateString))
+            dbCmd.Parameters.AddWithValue("DataCreazione", Now.ToShortDateString)
             dbCmd.Parameters.AddWithValue("IsCartellaFascicolo", 1)
             dbCmd.Connection = dbConn
 
@@ -852,7 +852,7 @@ Public Class frmMain
                 dbCmd.Parameters.AddWithValue("Titolo", szTitolo)
                 dbCmd.Parameters.AddWithValue("Posizione", szNewCartella)
                 dbCmd.Parameters.AddWithValue("IsCartella", 0)
-                dbCmd.Parameters.AddWithValue("DataCreazione", CStr(Now.ToShortDateString))
+                dbCmd.Parameters.AddWithValue("DataCreazione", Now.ToShortDateString)
                 dbCmd.Parameters.AddWithValue("IsCartellaFascicolo", 1)
             End If
             ' The reader is closed before ExecuteNonQuery because the same connection cannot run a
