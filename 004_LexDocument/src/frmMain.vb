@@ -1168,8 +1168,8 @@ Public Class frmMain
         Dim dbCmd As New SqlCommand(sSql, dbConn)
 
         Dim myDr As SqlDataReader
-        Dim sDb2() As String
-        Dim bMaxVal As Integer
+        Dim sParti() As String
+        Dim nMaxVal As Integer
         Try
             ' The bulk copy gets its own connection because dbConn is still busy with the open
             ' SELECT * reader, and one connection serves one active reader at a time.
@@ -1183,14 +1183,14 @@ Public Class frmMain
             If myDr.HasRows Then
                 While myDr.Read()
                     If myDr("TABLE_NAME").Contains("Documenti_") Then
-                        sDb2 = myDr("TABLE_NAME").Split("_")
+                        sParti = myDr("TABLE_NAME").Split("_")
                         ' The result is one more than the highest numeric suffix found, whatever
                         ' order the rows come in. With Documenti_3 and Documenti_7 present the new
                         ' table is Documenti_8, and with none it is Documenti_0. A suffix that is
                         ' not a number makes CInt throw, so no backup table is created, the log
                         ' records it and the realignment does not run.
-                        If bMaxVal <= CInt(sDb2(1)) Then
-                            bMaxVal = CInt(sDb2(1)) + 1
+                        If nMaxVal <= CInt(sParti(1)) Then
+                            nMaxVal = CInt(sParti(1)) + 1
                         End If
                     End If
 
@@ -1200,7 +1200,7 @@ Public Class frmMain
             ' SqlBulkCopy without column mappings copies by position, so this column list has to
             ' follow the column order of Documenti. Because Id is IDENTITY and no KeepIdentity
             ' option is set, the copied rows get new Id values.
-            sSql = "CREATE TABLE [dbo].[Documenti_" & bMaxVal & "](" & _
+            sSql = "CREATE TABLE [dbo].[Documenti_" & nMaxVal & "](" & _
                    vbTab & "[Id] [bigint] IDENTITY(1,1) NOT NULL," & _
                    "[Codice_Pra] [bigint] NULL," & _
                    "[Titolo] [nvarchar](255) NOT NULL," & _
@@ -1216,7 +1216,7 @@ Public Class frmMain
                     "[IsBloccato] [bit] NULL DEFAULT ((0))," & _
                     "[Id_Ute_RespDoc] [bigint] NULL DEFAULT ((0))," & _
                     "[IsCartellaFascicolo] [bit] NULL," & _
-                       "CONSTRAINT [PK_Documenti_" & bMaxVal & "] PRIMARY KEY CLUSTERED ([Id] ASC)" & _
+                       "CONSTRAINT [PK_Documenti_" & nMaxVal & "] PRIMARY KEY CLUSTERED ([Id] ASC)" & _
                     "WITH (PAD_INDEX  = OFF, STATISTICS_NORECOMPUTE  = OFF, IGNORE_DUP_KEY = OFF, ALLOW_ROW_LOCKS  = ON, ALLOW_PAGE_LOCKS  = ON) ON [PRIMARY]" & _
                     ") ON [PRIMARY]"
 
@@ -1227,7 +1227,7 @@ Public Class frmMain
             Using bulkCopy As New SqlBulkCopy(sourceConnection)
 
                 bulkCopy.DestinationTableName = _
-                    "dbo.Documenti_" & bMaxVal
+                    "dbo.Documenti_" & nMaxVal
                 If sourceConnection.State = ConnectionState.Closed Then sourceConnection.Open()
                 Try
                     ' Write from the source to the destination.
