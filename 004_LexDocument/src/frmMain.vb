@@ -1173,7 +1173,7 @@ Public Class frmMain
         Try
             ' The bulk copy gets its own connection because dbConn is still busy with the open
             ' SELECT * reader, and one connection serves one active reader at a time.
-            Dim sourceConnection As New SqlConnection(dbConn.ConnectionString)
+            Dim destinationConnection As New SqlConnection(dbConn.ConnectionString)
 
             Dim myCommand As SqlCommand
 
@@ -1224,11 +1224,11 @@ Public Class frmMain
             dbCmd.ExecuteNonQuery()
             myCommand = New SqlCommand("SELECT * FROM Documenti", dbConn)
             myDr = myCommand.ExecuteReader
-            Using bulkCopy As New SqlBulkCopy(sourceConnection)
+            Using bulkCopy As New SqlBulkCopy(destinationConnection)
 
                 bulkCopy.DestinationTableName = _
                     "dbo.Documenti_" & nMaxVal
-                If sourceConnection.State = ConnectionState.Closed Then sourceConnection.Open()
+                If destinationConnection.State = ConnectionState.Closed Then destinationConnection.Open()
                 Try
                     ' Write from the source to the destination.
                     bulkCopy.WriteToServer(myDr)
@@ -1241,7 +1241,7 @@ Public Class frmMain
                     ' object is automatically closed at the end
                     ' of the using block.
                     myDr.Close()
-                    sourceConnection.Close()
+                    destinationConnection.Close()
                 End Try
 
 
