@@ -947,13 +947,13 @@ Public Class frmMain
         Try
             If dbConn.State = ConnectionState.Closed Then dbConn.Open()
 
-            Dim lblPos As String = cmbPosizione.Text
+            Dim szPos As String = cmbPosizione.Text
 
-            If Not lblPos = "" Then
+            If Not szPos = "" Then
 
-                lblPos = Replace(lblPos, "/", "_")
-                lblPos = Replace(lblPos, "\", "_")
-                lblPos = "Pos_" & lblPos
+                szPos = Replace(szPos, "/", "_")
+                szPos = Replace(szPos, "\", "_")
+                szPos = "Pos_" & szPos
 
             End If
 
@@ -964,21 +964,21 @@ Public Class frmMain
                 Select Case drLocal("StrutturaCartelle")
                     Case "CLI_CO_POS" 'Cliente_Controparte_Posizione
                         If Not cmbControParte.Text.Trim = "" And Not cmbControParte.Text.Trim = "." Then
-                            NomeCartella = cmbCliente.Text.Trim & "_" & cmbControParte.Text.Trim & "_" & lblPos & "_PID_" & IdPraticaCorrente & "_P"
+                            NomeCartella = cmbCliente.Text.Trim & "_" & cmbControParte.Text.Trim & "_" & szPos & "_PID_" & IdPraticaCorrente & "_P"
                         Else
-                            NomeCartella = cmbCliente.Text.Trim & "_" & lblPos & "_PID_" & IdPraticaCorrente & "_P"
+                            NomeCartella = cmbCliente.Text.Trim & "_" & szPos & "_PID_" & IdPraticaCorrente & "_P"
                         End If
                     Case "CO_CLI_POS" 'Controparte_Cliente_Posizione
                         If Not cmbControParte.Text.Trim = "" And Not cmbControParte.Text.Trim = "." Then
-                            NomeCartella = cmbControParte.Text.Trim & "_" & cmbCliente.Text.Trim & "_" & lblPos & "_PID_" & IdPraticaCorrente & "_P"
+                            NomeCartella = cmbControParte.Text.Trim & "_" & cmbCliente.Text.Trim & "_" & szPos & "_PID_" & IdPraticaCorrente & "_P"
                         Else
-                            NomeCartella = cmbCliente.Text.Trim & "_" & lblPos & "_PID_" & IdPraticaCorrente & "_P"
+                            NomeCartella = cmbCliente.Text.Trim & "_" & szPos & "_PID_" & IdPraticaCorrente & "_P"
                         End If
                     Case "POS_CLI_CO"
                         If Not cmbControParte.Text.Trim = "" And Not cmbControParte.Text.Trim = "." Then
-                            NomeCartella = lblPos & "_" & cmbCliente.Text.Trim & "_" & cmbControParte.Text.Trim & "_PID_" & IdPraticaCorrente & "_P"
+                            NomeCartella = szPos & "_" & cmbCliente.Text.Trim & "_" & cmbControParte.Text.Trim & "_PID_" & IdPraticaCorrente & "_P"
                         Else
-                            NomeCartella = lblPos & "_" & cmbCliente.Text.Trim & "_PID_" & IdPraticaCorrente & "_P"
+                            NomeCartella = szPos & "_" & cmbCliente.Text.Trim & "_PID_" & IdPraticaCorrente & "_P"
                         End If
                     Case "CLI_CO" 'Cliente_Controparte
                         If Not cmbControParte.Text.Trim = "" And Not cmbControParte.Text.Trim = "." Then
