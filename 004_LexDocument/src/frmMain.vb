@@ -1105,14 +1105,14 @@ Public Class frmMain
             If dbConn.State = ConnectionState.Closed Then dbConn.Open()
 
             drLocal = dbCmd.ExecuteReader
-            Dim Opath As String
+            Dim szCartella As String
 
             While drLocal.Read
-                Opath = drLocal("Posizione")
-                If Opath.EndsWith(".") Then
-                    Opath = Opath.Substring(0, Len(Opath) - 1)
+                szCartella = drLocal("Posizione")
+                If szCartella.EndsWith(".") Then
+                    szCartella = szCartella.Substring(0, Len(szCartella) - 1)
                 End If
-                lst.Add(Opath)
+                lst.Add(szCartella)
             End While
             drLocal.Close()
             Return lst
