@@ -15,11 +15,11 @@ Module mLog
     Private Sub ScriviLog(ByVal nomeFile As String, ByVal mText As String)
         Dim percorso As String = My.Application.Info.DirectoryPath & "\" & nomeFile
         ' True opens in append mode, so earlier entries are kept and the file is created if missing.
-        Dim x As System.IO.StreamWriter = New System.IO.StreamWriter(percorso, True)
-        x.WriteLine(Date.Now.ToString("dd/MM/yyyy hh.mm.ss"))
-        x.WriteLine(mText)
-        x.WriteLine("*********************************************************")
-        x.Close()
+        Dim writer As System.IO.StreamWriter = New System.IO.StreamWriter(percorso, True)
+        writer.WriteLine(Date.Now.ToString("dd/MM/yyyy hh.mm.ss"))
+        writer.WriteLine(mText)
+        writer.WriteLine("*********************************************************")
+        writer.Close()
     End Sub
 
 End Module
