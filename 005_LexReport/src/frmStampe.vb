@@ -34,7 +34,7 @@ Public Class frmStampe
                 Stampa_Fascicolo_Pratica(iTipo)
             Case "Agenda"
                 'Chiamo la routine che mi genera il report dell'agenda in base ai filtri selezionati
-                Stampa_Agenga(iTipo)
+                Stampa_Agenda(iTipo)
             Case "Fattura"
                 'Chiamo la routine che mi genera il report della fatturazione
                 Stampa_Fattura(iTipo)
@@ -242,7 +242,7 @@ Public Class frmStampe
     ''' or export dialog. szParam(2) sets Param_Note and szParam(3) picks the day, week or month
     ''' range.
     ''' </summary>
-    Public Sub Stampa_Agenga(ByVal iTipo As Integer)
+    Public Sub Stampa_Agenda(ByVal iTipo As Integer)
         Dim r As New DevExpress.XtraReports.UI.XtraReport
         Dim szNomeReport As String     'Variabile utilizzata per memorizzare il nome del report
         Dim sStringFile As New IO.StringWriter      'Variabile utilizzata per lo scorrimento dei file
