@@ -25,12 +25,12 @@ Public Class frmGoogle
                 builder.Append(szTempState + ",+")
             End If
             If szCapCode <> String.Empty Then
-                szTempCodCap = Uri.EscapeDataString(szCapCode.ToString)
+                szTempCodCap = Uri.EscapeDataString(szCapCode)
                 builder.Append(szTempCodCap)
             End If
             WebBrowser1.Navigate(builder.ToString())
         Catch Ex As Exception
-            MsgBox(Ex.Message.ToString(), MsgBoxStyle.OkOnly, "Unable to Retrieve Map")
+            MsgBox(Ex.Message, MsgBoxStyle.OkOnly, "Unable to Retrieve Map")
         End Try
     End Sub
 End Class
