@@ -359,9 +359,7 @@ Public Class frmDataMember
             sqlDA.SelectCommand = cmd
             sqlDA.Fill(dataSet)
 
-            Dim dataView As DataView
-            dataView = dataSet.Tables(0).DefaultView
-            Return dataView
+            Return dataSet.Tables(0).DefaultView
         Catch ex As Exception
             Throw ex
         End Try
