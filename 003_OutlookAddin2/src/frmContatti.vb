@@ -241,8 +241,8 @@ Public Class frmContatti
         btnAnnulla.Enabled = True
     End Sub
     Private Sub CreaAggiornaAnagraficaLegalSystem(ByVal otl_AppoContact As Outlook.ContactItem, Optional ByVal bIsAggiorna As Boolean = False, Optional ByVal lIdAnagrafica As Long = 0)
-        Dim strUpdateAnagrafica As String
-        Dim strInsertAnagrafica As String
+        Dim strAnagraficaOleDb As String
+        Dim strAnagraficaSql As String
 
         Dim strNome As String
         Dim strCognome As String
@@ -287,8 +287,8 @@ Public Class frmContatti
                 Exit Sub
             End If
 
-            strUpdateAnagrafica = Nothing
-            strInsertAnagrafica = Nothing
+            strAnagraficaOleDb = Nothing
+            strAnagraficaSql = Nothing
 
             strNome = "''"
             strCognome = "''"
@@ -450,114 +450,114 @@ Public Class frmContatti
             End With
 
             If bIsAggiorna = True Then
-                strUpdateAnagrafica = "UPDATE ANAGRAFICA SET "
-                strInsertAnagrafica = strUpdateAnagrafica
+                strAnagraficaOleDb = "UPDATE ANAGRAFICA SET "
+                strAnagraficaSql = strAnagraficaOleDb
             Else
-                strUpdateAnagrafica = "INSERT INTO ANAGRAFICA (Nome, Cognome, IsFisicaGiuridica, Sesso, DataNascita, PartitaIva, CodiceFiscale, IndirizzoRes, NumCivicoRes, CapRes, CittaRes, ProvRes, NumeroFax, NumeroTel, StatoCivile, TipoSocieta, [Note], Nazionalita, Stato, Email, DataUpdate, NumeroTel_2, NumeroTel_3, NumeroTel_4, Titolo, Professione, EntryIdOutlook, OutlookUpdate)  VALUES ("
-                strInsertAnagrafica = "INSERT INTO ANAGRAFICA (Nome, Cognome, IsFisicaGiuridica, Sesso, DataNascita, PartitaIva, CodiceFiscale, IndirizzoRes, NumCivicoRes, CapRes, CittaRes, ProvRes, NumeroFax, NumeroTel, StatoCivile, TipoSocieta, Note, Nazionalita, Stato, Email, DataUpdate, NumeroTel_2, NumeroTel_3, NumeroTel_4, Titolo, Professione, IsSostitutoImposta, EntryIdOutlook, OutlookUpdate)  VALUES ("
+                strAnagraficaOleDb = "INSERT INTO ANAGRAFICA (Nome, Cognome, IsFisicaGiuridica, Sesso, DataNascita, PartitaIva, CodiceFiscale, IndirizzoRes, NumCivicoRes, CapRes, CittaRes, ProvRes, NumeroFax, NumeroTel, StatoCivile, TipoSocieta, [Note], Nazionalita, Stato, Email, DataUpdate, NumeroTel_2, NumeroTel_3, NumeroTel_4, Titolo, Professione, EntryIdOutlook, OutlookUpdate)  VALUES ("
+                strAnagraficaSql = "INSERT INTO ANAGRAFICA (Nome, Cognome, IsFisicaGiuridica, Sesso, DataNascita, PartitaIva, CodiceFiscale, IndirizzoRes, NumCivicoRes, CapRes, CittaRes, ProvRes, NumeroFax, NumeroTel, StatoCivile, TipoSocieta, Note, Nazionalita, Stato, Email, DataUpdate, NumeroTel_2, NumeroTel_3, NumeroTel_4, Titolo, Professione, IsSostitutoImposta, EntryIdOutlook, OutlookUpdate)  VALUES ("
             End If
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "Nome = ", Nothing) & strNome & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Nome = ", Nothing) & strNome & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "Nome = ", Nothing) & strNome & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Nome = ", Nothing) & strNome & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "Cognome = ", Nothing) & strCognome & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Cognome = ", Nothing) & strCognome & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "Cognome = ", Nothing) & strCognome & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Cognome = ", Nothing) & strCognome & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "IsFisicaGiuridica = ", Nothing) & IIf(bIsFisicaGiuridica, "True", "False") & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "IsFisicaGiuridica = ", Nothing) & IIf(bIsFisicaGiuridica, "'True'", "'False'") & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "IsFisicaGiuridica = ", Nothing) & IIf(bIsFisicaGiuridica, "True", "False") & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "IsFisicaGiuridica = ", Nothing) & IIf(bIsFisicaGiuridica, "'True'", "'False'") & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "Sesso = ", Nothing) & strSesso & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Sesso = ", Nothing) & strSesso & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "Sesso = ", Nothing) & strSesso & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Sesso = ", Nothing) & strSesso & ", "
 
             If bIsAggiorna Then
                 If strDataNascita <> "Null" Then
-                    strUpdateAnagrafica = strUpdateAnagrafica & "DataNascita = " & strDataNascita & ", "
-                    strInsertAnagrafica = strInsertAnagrafica & "DataNascita = " & TYPED(strDataNascitaTemp) & ", "
+                    strAnagraficaOleDb = strAnagraficaOleDb & "DataNascita = " & strDataNascita & ", "
+                    strAnagraficaSql = strAnagraficaSql & "DataNascita = " & TYPED(strDataNascitaTemp) & ", "
                 End If
             Else
-                strUpdateAnagrafica = strUpdateAnagrafica & strDataNascita & ", "
-                strInsertAnagrafica = strInsertAnagrafica & TYPED(strDataNascitaTemp) & ", "
+                strAnagraficaOleDb = strAnagraficaOleDb & strDataNascita & ", "
+                strAnagraficaSql = strAnagraficaSql & TYPED(strDataNascitaTemp) & ", "
             End If
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "PartitaIva = ", Nothing) & strPartitaIva & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "PartitaIva = ", Nothing) & strPartitaIva & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "PartitaIva = ", Nothing) & strPartitaIva & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "PartitaIva = ", Nothing) & strPartitaIva & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "CodiceFiscale = ", Nothing) & strCodiceFiscale & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "CodiceFiscale = ", Nothing) & strCodiceFiscale & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "CodiceFiscale = ", Nothing) & strCodiceFiscale & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "CodiceFiscale = ", Nothing) & strCodiceFiscale & ", "
 
             If strIndirizzo <> "''" Then
                 strNumCivicoRes = Dopap(GetNumCivicoRes(strIndirizzo))
                 strIndirizzo = Dopap(strIndirizzo)
             End If
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "IndirizzoRes = ", Nothing) & strIndirizzo & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "IndirizzoRes = ", Nothing) & strIndirizzo & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "IndirizzoRes = ", Nothing) & strIndirizzo & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "IndirizzoRes = ", Nothing) & strIndirizzo & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "NumCivicoRes = ", Nothing) & strNumCivicoRes & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "NumCivicoRes = ", Nothing) & strNumCivicoRes & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "NumCivicoRes = ", Nothing) & strNumCivicoRes & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "NumCivicoRes = ", Nothing) & strNumCivicoRes & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "CapRes = ", Nothing) & strCAP & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "CapRes = ", Nothing) & strCAP & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "CapRes = ", Nothing) & strCAP & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "CapRes = ", Nothing) & strCAP & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "CittaRes = ", Nothing) & strCitta & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "CittaRes = ", Nothing) & strCitta & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "CittaRes = ", Nothing) & strCitta & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "CittaRes = ", Nothing) & strCitta & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "ProvRes = ", Nothing) & strProvincia & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "ProvRes = ", Nothing) & strProvincia & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "ProvRes = ", Nothing) & strProvincia & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "ProvRes = ", Nothing) & strProvincia & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "NumeroFax = ", Nothing) & strNumeroFax & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "NumeroFax = ", Nothing) & strNumeroFax & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "NumeroFax = ", Nothing) & strNumeroFax & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "NumeroFax = ", Nothing) & strNumeroFax & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "NumeroTel = ", Nothing) & strNumeroTel & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "NumeroTel = ", Nothing) & strNumeroTel & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "NumeroTel = ", Nothing) & strNumeroTel & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "NumeroTel = ", Nothing) & strNumeroTel & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "StatoCivile = ", Nothing) & "1" & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "StatoCivile = ", Nothing) & "1" & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "StatoCivile = ", Nothing) & "1" & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "StatoCivile = ", Nothing) & "1" & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "TipoSocieta = ", Nothing) & "1" & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "TipoSocieta = ", Nothing) & "1" & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "TipoSocieta = ", Nothing) & "1" & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "TipoSocieta = ", Nothing) & "1" & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "[Note] = ", Nothing) & strNote & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Note = ", Nothing) & strNote & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "[Note] = ", Nothing) & strNote & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Note = ", Nothing) & strNote & ", "
 
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "Nazionalita = ", Nothing) & strNazionalita & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Nazionalita = ", Nothing) & strNazionalita & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "Nazionalita = ", Nothing) & strNazionalita & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Nazionalita = ", Nothing) & strNazionalita & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "Stato = ", Nothing) & strStato & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Stato = ", Nothing) & strStato & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "Stato = ", Nothing) & strStato & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Stato = ", Nothing) & strStato & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "Email = ", Nothing) & strEmail & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Email = ", Nothing) & strEmail & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "Email = ", Nothing) & strEmail & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Email = ", Nothing) & strEmail & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "DataUpdate = ", Nothing) & strDataUpdate & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "DataUpdate = ", Nothing) & TYPED_ORA(strDataUpdateTemp) & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "DataUpdate = ", Nothing) & strDataUpdate & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "DataUpdate = ", Nothing) & TYPED_ORA(strDataUpdateTemp) & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "NumeroTel_2 = ", Nothing) & strNumeroTel_2 & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "NumeroTel_2 = ", Nothing) & strNumeroTel_2 & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "NumeroTel_2 = ", Nothing) & strNumeroTel_2 & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "NumeroTel_2 = ", Nothing) & strNumeroTel_2 & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "NumeroTel_3 = ", Nothing) & strNumeroTel_3 & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "NumeroTel_3 = ", Nothing) & strNumeroTel_3 & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "NumeroTel_3 = ", Nothing) & strNumeroTel_3 & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "NumeroTel_3 = ", Nothing) & strNumeroTel_3 & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "NumeroTel_4 = ", Nothing) & strNumeroTel_4 & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "NumeroTel_4 = ", Nothing) & strNumeroTel_4 & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "NumeroTel_4 = ", Nothing) & strNumeroTel_4 & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "NumeroTel_4 = ", Nothing) & strNumeroTel_4 & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "Titolo = ", Nothing) & strTitolo & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Titolo = ", Nothing) & strTitolo & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "Titolo = ", Nothing) & strTitolo & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Titolo = ", Nothing) & strTitolo & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "Professione = ", Nothing) & strProfessione & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "Professione = ", Nothing) & strProfessione & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "Professione = ", Nothing) & strProfessione & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "Professione = ", Nothing) & strProfessione & ", "
 
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "IsSostitutoImposta = ", Nothing) & "'False'" & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "IsSostitutoImposta = ", Nothing) & "'False'" & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "EntryIdOutlook = ", Nothing) & strCodiceEntry & ", "
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "EntryIdOutlook = ", Nothing) & strCodiceEntry & ", "
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "EntryIdOutlook = ", Nothing) & strCodiceEntry & ", "
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "EntryIdOutlook = ", Nothing) & strCodiceEntry & ", "
 
-            strUpdateAnagrafica = strUpdateAnagrafica & IIf(bIsAggiorna, "OutlookUpdate = ", Nothing) & strOutlookUpdate & IIf(bIsAggiorna, " WHERE ID_Ana = " & lIdAnagrafica, " )") & ""
-            strInsertAnagrafica = strInsertAnagrafica & IIf(bIsAggiorna, "OutlookUpdate = ", Nothing) & TYPED_ORA(strOutlookUpdateTemp) & IIf(bIsAggiorna, " WHERE ID_Ana = " & lIdAnagrafica, " )") & ""
+            strAnagraficaOleDb = strAnagraficaOleDb & IIf(bIsAggiorna, "OutlookUpdate = ", Nothing) & strOutlookUpdate & IIf(bIsAggiorna, " WHERE ID_Ana = " & lIdAnagrafica, " )") & ""
+            strAnagraficaSql = strAnagraficaSql & IIf(bIsAggiorna, "OutlookUpdate = ", Nothing) & TYPED_ORA(strOutlookUpdateTemp) & IIf(bIsAggiorna, " WHERE ID_Ana = " & lIdAnagrafica, " )") & ""
 
-            myMelmelorAccess.OleDbCommand = strUpdateAnagrafica
-            myMelmelorAccess.SqlCommand = strInsertAnagrafica
+            myMelmelorAccess.OleDbCommand = strAnagraficaOleDb
+            myMelmelorAccess.SqlCommand = strAnagraficaSql
             myMelmelorAccess.ExecuteNonQuery()
 
             ' Aggiunge nelle categorie "LegalSystem" su Outlook.
