@@ -121,8 +121,8 @@ Public Class frmContatti
             Call ChiudiConnessione()
             Call ApriConnessione()
 
-            myMelmelorAccess.SqlCommand = "SELECT EntryIdOutlook, OutlookUpdate, DataUpdate, ID_Ana FROM ANAGRAFICA where ID_Ana <> 1 AND  EntryIdOutlook = " & "'".ToString & otl_CurrentContact.EntryID.ToString & "'".ToString & ""
-            myMelmelorAccess.OleDbCommand = "SELECT  EntryIdOutlook, OutlookUpdate, DataUpdate, ID_Ana FROM ANAGRAFICA where ID_Ana <> 1 AND  EntryIdOutlook = " & "'".ToString & otl_CurrentContact.EntryID.ToString & "'".ToString & ""
+            myMelmelorAccess.SqlCommand = "SELECT EntryIdOutlook, OutlookUpdate, DataUpdate, ID_Ana FROM ANAGRAFICA where ID_Ana <> 1 AND  EntryIdOutlook = " & "'" & otl_CurrentContact.EntryID.ToString & "'" & ""
+            myMelmelorAccess.OleDbCommand = "SELECT  EntryIdOutlook, OutlookUpdate, DataUpdate, ID_Ana FROM ANAGRAFICA where ID_Ana <> 1 AND  EntryIdOutlook = " & "'" & otl_CurrentContact.EntryID.ToString & "'" & ""
             myDataTableCollection = myMelmelorAccess.Execute()
             myDataTable = myDataTableCollection.Item(0)
             drRows = myDataTable.Select()
