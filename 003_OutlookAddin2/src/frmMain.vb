@@ -106,11 +106,9 @@ Public Class frmMain
     End Sub
 
     Private Function GetCampo(ByVal myObject As Object) As String
-        Dim GetCampoRet As String
         ' ToString is called in both branches, so myObject must not be Nothing. The marker "NULLO"
         ' maps to Nothing.
-        GetCampoRet = IIf(myObject.ToString = "NULLO", Nothing, myObject.ToString)
-        Return GetCampoRet
+        Return IIf(myObject.ToString = "NULLO", Nothing, myObject.ToString)
     End Function
 
     Private Sub CaricaCombo()
