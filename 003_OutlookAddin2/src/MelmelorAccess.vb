@@ -42,7 +42,7 @@ Public Class MelmelorAccess
             ' for the caller.
             MessageBox.Show( _
                     "Errore durante l'apertura della connessione al database" & ControlChars.NewLine & _
-                    "Messaggio eccezione : " & ex.Message.ToString & ControlChars.NewLine & ControlChars.NewLine & _
+                    "Messaggio eccezione : " & ex.Message & ControlChars.NewLine & ControlChars.NewLine & _
                     "ConnectionString : " & strConnectionString, _
                     "Errore", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
@@ -96,7 +96,7 @@ Public Class MelmelorAccess
 
             MessageBox.Show( _
                     "Errore durante l'impostazione della connessione del database" & ControlChars.NewLine & _
-                    "Messaggio eccezione : " & ex.Message.ToString, _
+                    "Messaggio eccezione : " & ex.Message, _
                     "Errore", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End Try

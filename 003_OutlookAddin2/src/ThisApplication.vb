@@ -197,17 +197,17 @@ Partial Public NotInheritable Class ThisApplication
 
     Private Sub AggiungiToolbar()
 
-        Dim am As CommandBar
+        Dim bar As CommandBar
 
         Try
 
             'Cerco se esiste la barra
-            For Each am In Me.otl_Explorer.CommandBars
+            For Each bar In Me.otl_Explorer.CommandBars
                 ' Both this lookup and RimuoviToolbar find the bar by the name "LegalSystem".
                 ' Change them together.
-                If am.Name = "LegalSystem" Then
+                If bar.Name = "LegalSystem" Then
                     'Cancello la barra precedente
-                    am.Delete()
+                    bar.Delete()
                 End If
             Next
 
@@ -228,14 +228,14 @@ Partial Public NotInheritable Class ThisApplication
 
     Private Sub RimuoviToolbar()
 
-        Dim am As CommandBar
+        Dim bar As CommandBar
 
         Try
             'Cerco se esiste la barra
-            For Each am In Me.otl_Explorer.CommandBars
-                If am.Name = "LegalSystem" Then
+            For Each bar In Me.otl_Explorer.CommandBars
+                If bar.Name = "LegalSystem" Then
                     'Cancello la barra
-                    am.Delete()
+                    bar.Delete()
                 End If
             Next
 

@@ -340,8 +340,8 @@ Public Class frmContatti
                 End Select
 
                 If .Birthday <> CDate(Nothing) Then
-                    strDataNascita = "#" & Format(.Birthday, "MM/dd/yyyy").ToString & "#"
-                    strDataNascitaTemp = Format(.Birthday, "dd/MM/yyyy").ToString
+                    strDataNascita = "#" & Format(.Birthday, "MM/dd/yyyy") & "#"
+                    strDataNascitaTemp = Format(.Birthday, "dd/MM/yyyy")
                     If Format(.Birthday, "dd/MM/yyyy") = "01/01/4501" Then
                         strDataNascita = "#01/01/1900#"
                         strDataNascitaTemp = "01/01/1900"
@@ -433,8 +433,8 @@ Public Class frmContatti
                 If bIsFisicaGiuridica = False AndAlso .BusinessAddressCountry IsNot Nothing Then strStato = Dopap(.BusinessAddressCountry)
                 If .Email1Address IsNot Nothing Then strEmail = Dopap(.Email1Address)
 
-                strDataUpdate = "#" & Format(Now, "MM/dd/yyyy HH:mm:ss").ToString & "#"
-                strDataUpdateTemp = Format(Now, "dd/MM/yyyy HH:mm:ss").ToString
+                strDataUpdate = "#" & Format(Now, "MM/dd/yyyy HH:mm:ss") & "#"
+                strDataUpdateTemp = Format(Now, "dd/MM/yyyy HH:mm:ss")
 
                 strNumeroTel_2 = Dopap(.OtherTelephoneNumber)
                 strNumeroTel_3 = Dopap(.Business2TelephoneNumber)
@@ -445,8 +445,8 @@ Public Class frmContatti
 
                 strCodiceEntry = Dopap(.EntryID)
 
-                strOutlookUpdate = "#" & Format(Now, "MM/dd/yyyy HH:mm:ss").ToString & "#"
-                strOutlookUpdateTemp = Format(Now, "dd/MM/yyyy HH:mm:ss").ToString
+                strOutlookUpdate = "#" & Format(Now, "MM/dd/yyyy HH:mm:ss") & "#"
+                strOutlookUpdateTemp = Format(Now, "dd/MM/yyyy HH:mm:ss")
             End With
 
             If bIsAggiorna = True Then
@@ -774,10 +774,10 @@ Public Class frmContatti
     Private Sub AggiornaAnagraficaLegalSystem(ByVal strIdAna As String, ByVal otl_AppoContact As Outlook.ContactItem)
         Try
             myMelmelorAccess.SqlCommand = "UPDATE Anagrafica SET EntryIdOutlook = " & "'" & otl_AppoContact.EntryID & "'," & _
-                                         " OutlookUpdate = " & TYPED_ORA(Format(Now, "dd/MM/yyyy HH:mm:ss").ToString) & _
+                                         " OutlookUpdate = " & TYPED_ORA(Format(Now, "dd/MM/yyyy HH:mm:ss")) & _
                                          " WHERE ID_Ana = " & strIdAna
             myMelmelorAccess.OleDbCommand = "UPDATE Anagrafica SET EntryIdOutlook = " & "'" & otl_AppoContact.EntryID & "'," & _
-                                           " OutlookUpdate = #" & Format(Now, "MM/dd/yyyy HH:mm:ss").ToString & "#" & _
+                                           " OutlookUpdate = #" & Format(Now, "MM/dd/yyyy HH:mm:ss") & "#" & _
                                            " WHERE ID_Ana = " & strIdAna
             myMelmelorAccess.ExecuteNonQuery()
 
@@ -789,13 +789,13 @@ Public Class frmContatti
         Try
             myMelmelorAccess.SqlCommand = "UPDATE Anagrafica " & _
                                          "SET EntryIdOutlook = Null, " & _
-                                         "OutlookUpdate = " & TYPED_ORA(Format(Now, "dd/MM/yyyy HH:mm:ss").ToString) & _
+                                         "OutlookUpdate = " & TYPED_ORA(Format(Now, "dd/MM/yyyy HH:mm:ss")) & _
                                          " WHERE " & _
                                          "ID_Ana = " & drCurrentRow.Item("ID_Ana")
 
             myMelmelorAccess.OleDbCommand = "UPDATE Anagrafica " & _
                                           "SET EntryIdOutlook = Null, " & _
-                                          " OutlookUpdate = #" & Format(Now, "MM/dd/yyyy HH:mm:ss").ToString & "# " & _
+                                          " OutlookUpdate = #" & Format(Now, "MM/dd/yyyy HH:mm:ss") & "# " & _
                                           " WHERE " & _
                                           " ID_Ana = " & drCurrentRow.Item("ID_Ana")
             myMelmelorAccess.ExecuteNonQuery()
