@@ -263,11 +263,11 @@ Public Class frmMain
                 If EDITION = 1 Then
                     szSQL = "UPDATE Utenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=1 AND (CF<>'' OR PIva<>'') AND IsSTUDIO='true'"
                     Dim cmd2 As New SqlCommand(szSQL, cnGlobalSQL)
-                    Dim nRighe As Integer = cmd2.ExecuteNonQuery()
+                    cmd2.ExecuteNonQuery()
                 Else
                     szSQL = "UPDATE Utenti SET Pub_TeamPortal=4 WHERE Pub_TeamPortal=1 AND (CF<>'' OR PIva<>'') AND IsSTUDIO=true"
                     Dim cmd2 As New OleDbCommand(szSQL, cnGlobal)
-                    Dim nRighe As Integer = cmd2.ExecuteNonQuery()
+                    cmd2.ExecuteNonQuery()
 
                 End If
             End If
@@ -1136,11 +1136,11 @@ Public Class frmMain
                 If EDITION = 1 Then
                     Dim cmd As New SqlCommand(szSQL, cnGlobalSQL)
                     cmd.Parameters.AddWithValue("@Id", rowDocumento("id"))
-                    Dim nRighe As Integer = cmd.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
                 Else
                     Dim cmd As New OleDbCommand(szSQL, cnGlobal)
                     cmd.Parameters.AddWithValue("@Id", rowDocumento("id"))
-                    Dim nRighe As Integer = cmd.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
                 End If
 
                 MessageBox.Show("Esportazione Documenti effettuata", "Esportazione Teamportal", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -1411,7 +1411,6 @@ Public Class frmMain
 
                     End Select
                     If EDITION = 1 Then
-                        Dim nRighe As Integer
 
                         ' The reader over studio users still holds cnGlobalSQL, as in
                         ' Crea_Xml_ANAGRAFICA4AZIENDE. The state updates therefore go through a
@@ -1422,20 +1421,19 @@ Public Class frmMain
 
                         Dim cmd As New SqlCommand(szSQL1, cnGlobal)
                         cmd.Parameters.AddWithValue("@Prop", cllUtenti("Id_Utente"))
-                        nRighe = cmd.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
                         cmd.CommandText = szSQL2
-                        nRighe = cmd.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
                         cnGlobal.Close()
                     Else
-                        Dim nRighe As Integer
                         Dim cnGlobal As New OleDbConnection
                         cnGlobal.ConnectionString = Me.cnGlobal.ConnectionString
                         cnGlobal.Open()
                         Dim cmd As New OleDbCommand(szSQL1, cnGlobal)
                         cmd.Parameters.AddWithValue("@Prop", cllUtenti("Id_Utente"))
-                        nRighe = cmd.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
                         cmd.CommandText = szSQL2
-                        nRighe = cmd.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
                         cnGlobal.Close()
 
                     End If
@@ -1641,7 +1639,7 @@ Public Class frmMain
 
 
                     Dim cmd As New SqlCommand(szSQL2, cnGlobalSQL)
-                    Dim nRighe As Integer = cmd.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
                     'EsportazioneRiferimenti
                     Crea_XML_RIFERIMENTI(rowPRATICA("id_pra"))
                     Crea_XML_DETTAGLI(rowPRATICA("id_pra"))
