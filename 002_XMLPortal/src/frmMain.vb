@@ -1519,8 +1519,7 @@ Public Class frmMain
         ' err.txt is written by export.bat from the exporter's %errorlevel%, and "0" is the only
         ' value callers treat as success. If the file is missing, ReadAllText throws and the
         ' caller's handler takes over.
-        Dim responsetext As String = System.IO.File.ReadAllText(szPathElaborazioni & "err.txt")
-        LOADRESULT = responsetext.Trim()
+        LOADRESULT = System.IO.File.ReadAllText(szPathElaborazioni & "err.txt").Trim()
 
     End Function
     Private Sub cmbTipoCaricamento_SelectedIndexChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbTipoCaricamento.SelectedIndexChanged
