@@ -1058,7 +1058,7 @@ Public Class frmMain
 
                 'GRUPPO ANAGRAFICA----------------------------------------------------------
                 xmlNode = xmlDOC.SelectSingleNode("//EXPORT2TP/DATI/sd001_re_azienda_proprietaria_id_bp003/gruppo_anag")
-                ' The document id is passed as idPra. False reads owners from Anagrafica, and True
+                ' The document id is passed as idDoc. False reads owners from Anagrafica, and True
                 ' below reads them from Utenti.
                 Crea_SD_Gruppi_ANAG(xmlDOC, xmlNode, CLng(rowDocumento("id")), False)
 
@@ -1164,7 +1164,7 @@ Public Class frmMain
     ''' is not empty, with fixed flags: SMS False, GM True, EMAIL False, under xmlNod, the
     ''' gruppo_anag node of the block being filled.
     ''' </summary>
-    Private Sub Crea_SD_Gruppi_ANAG(ByRef xmlDocumento As XmlDocument, ByRef xmlNod As XmlNode, ByVal idPra As Long, ByVal bUtenti As Boolean)
+    Private Sub Crea_SD_Gruppi_ANAG(ByRef xmlDocumento As XmlDocument, ByRef xmlNod As XmlNode, ByVal idDoc As Long, ByVal bUtenti As Boolean)
 
         Dim listaSentenze As New DataSet
         Dim szSQL As String
@@ -1174,9 +1174,9 @@ Public Class frmMain
             If bUtenti = True Then
                 ' IsUtente is compared with the string 'true' on SQL Server and with the bare
                 ' keyword on Jet.
-                szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Utenti ON R_ProprietariDocumenti.R_IdOwner = Utenti.ID_Utente WHERE R_idDoc= " & idPra & " AND IsUtente='true'"
+                szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Utenti ON R_ProprietariDocumenti.R_IdOwner = Utenti.ID_Utente WHERE R_idDoc= " & idDoc & " AND IsUtente='true'"
             Else
-                szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Anagrafica ON R_ProprietariDocumenti.R_IdOwner = Anagrafica.ID_Ana WHERE R_idDoc= " & idPra & " AND IsUtente='False' "
+                szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Anagrafica ON R_ProprietariDocumenti.R_IdOwner = Anagrafica.ID_Ana WHERE R_idDoc= " & idDoc & " AND IsUtente='False' "
             End If
 
             Dim addapterQ1 As New SqlDataAdapter(szSQL, cnGlobalSQL)
@@ -1185,9 +1185,9 @@ Public Class frmMain
         Else
 
             If bUtenti = True Then
-                szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Utenti ON R_ProprietariDocumenti.R_IdOwner = Utenti.ID_Utente WHERE R_idDoc= " & idPra & " AND IsUtente=true "
+                szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Utenti ON R_ProprietariDocumenti.R_IdOwner = Utenti.ID_Utente WHERE R_idDoc= " & idDoc & " AND IsUtente=true "
             Else
-                szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Anagrafica ON R_ProprietariDocumenti.R_IdOwner = Anagrafica.ID_Ana WHERE R_idDoc= " & idPra & " AND IsUtente=False "
+                szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Anagrafica ON R_ProprietariDocumenti.R_IdOwner = Anagrafica.ID_Ana WHERE R_idDoc= " & idDoc & " AND IsUtente=False "
             End If
             Dim addapter As New OleDbDataAdapter(szSQL, cnGlobal)
             addapter.Fill(listaSentenze, "GRUPPO_ANAG")
