@@ -1552,10 +1552,10 @@ Public Class frmMain
     ''' details, each with its own exporter run.
     ''' </summary>
     Private Sub Crea_Xml_GUIDA_FASCICOLI()
-        Dim szPraticaGuida, szNomeFile As String
+        Dim szFileDati, szNomeFile As String
         szNomeFile = Now.ToString()
         Dim szDirDestinazione As String = szPathElaborazioni & "FASCICOLI\"
-        szPraticaGuida = Now.ToString()
+        szFileDati = Now.ToString()
 
         Try
 
@@ -1617,12 +1617,12 @@ Public Class frmMain
 
                 xmlDOC.Save(szNomeFile)
 
-                szPraticaGuida = Crea_XML_FASCICOLO(CLng(rowPRATICA("id_pra")))
-                If szPraticaGuida = "" Then Continue For
+                szFileDati = Crea_XML_FASCICOLO(CLng(rowPRATICA("id_pra")))
+                If szFileDati = "" Then Continue For
 
                 CaricaSettings()
                 PulisciLog()
-                EsportaVersoTP(szExe, szHttp, szPraticaGuida, szNomeFile, szPathElaborazioni & "export2tp.log", szPathElaborazioni & "export2tp.err", "", "", False)
+                EsportaVersoTP(szExe, szHttp, szFileDati, szNomeFile, szPathElaborazioni & "export2tp.log", szPathElaborazioni & "export2tp.err", "", "", False)
 
                 If LOADRESULT() = "0" Then
                     'aggiorno exporttoweb =1
