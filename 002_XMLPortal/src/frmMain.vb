@@ -163,15 +163,15 @@ Public Class frmMain
             If EDITION = 1 Then
                 'SQL
                 szSQL = "SELECT Utenti.ID_Utente,Utenti.NomeUtente, Utenti.NomeEsteso,Utenti.CF, Utenti.PIva, Utenti.ForoIscrizione, Utenti.DomicilioRA, Utenti.EmailUte, ConfigGenerale.Indirizzo, ConfigGenerale.Citta, ConfigGenerale.Prov, ConfigGenerale.CAP, ConfigGenerale.Telefono, ConfigGenerale.Fax,Utenti.CognomeTP,Utenti.NomeTP,Utenti.SessoTP FROM Utenti, ConfigGenerale WHERE Pub_TeamPortal= 1 AND (CF<>'' OR PIva<>'') AND IsSTUDIO='true'"
-                Dim addapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
-                addapter.Fill(dstTeamportal, "Anagrafica")
-                addapter.Dispose()
+                Dim adapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
+                adapter.Fill(dstTeamportal, "Anagrafica")
+                adapter.Dispose()
             Else
                 'ACCESS
                 szSQL = "SELECT Utenti.ID_Utente,Utenti.NomeUtente, Utenti.NomeEsteso,Utenti.CF, Utenti.PIva, Utenti.ForoIscrizione, Utenti.DomicilioRA, Utenti.EmailUte, ConfigGenerale.Indirizzo, ConfigGenerale.Citta, ConfigGenerale.Prov, ConfigGenerale.CAP, ConfigGenerale.Telefono, ConfigGenerale.Fax,Utenti.CognomeTP,Utenti.NomeTP,Utenti.SessoTP FROM Utenti, ConfigGenerale WHERE Pub_TeamPortal= 1 AND (CF<>'' OR PIva<>'') AND IsSTUDIO=true"
-                Dim addapter As New OleDbDataAdapter(szSQL, cnGlobal)
-                addapter.Fill(dstTeamportal, "Anagrafica")
-                addapter.Dispose()
+                Dim adapter As New OleDbDataAdapter(szSQL, cnGlobal)
+                adapter.Fill(dstTeamportal, "Anagrafica")
+                adapter.Dispose()
 
             End If
 
@@ -895,12 +895,12 @@ Public Class frmMain
             dstTeamportal = New DataSet()
             If EDITION = 1 Then
                 szSQL = "SELECT * FROM Documenti WHERE Pub_TeamPortal=1"
-                Dim addapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
-                addapter.Fill(dstTeamportal, "Documenti")
+                Dim adapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
+                adapter.Fill(dstTeamportal, "Documenti")
             Else
                 szSQL = "SELECT * FROM Documenti WHERE Pub_TeamPortal=1"
-                Dim Iadapter As New OleDbDataAdapter(szSQL, cnGlobal)
-                Iadapter.Fill(dstTeamportal, "Documenti")
+                Dim adapter As New OleDbDataAdapter(szSQL, cnGlobal)
+                adapter.Fill(dstTeamportal, "Documenti")
             End If
 
             For Each rowDocumento In dstTeamportal.Tables("Documenti").Rows
@@ -982,10 +982,10 @@ Public Class frmMain
                 " WHERE Documenti.PUB_TeamPortal= " & operazione_Doc.Valore
 
 
-                Dim addapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
-                addapter.Fill(dstTeamportal, "Documenti")
+                Dim adapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
+                adapter.Fill(dstTeamportal, "Documenti")
 
-                Dim custCB As SqlCommandBuilder = New SqlCommandBuilder(addapter)
+                Dim custCB As SqlCommandBuilder = New SqlCommandBuilder(adapter)
 
 
             Else
@@ -997,10 +997,10 @@ Public Class frmMain
                    "Anagrafica.ID_Ana = Pratica.ID_Cliente" & _
                    " WHERE Documenti.PUB_TeamPortal= " & operazione_Doc.Valore
 
-                Dim addapter As New OleDbDataAdapter(szSQL, cnGlobal)
-                addapter.Fill(dstTeamportal, "Documenti")
+                Dim adapter As New OleDbDataAdapter(szSQL, cnGlobal)
+                adapter.Fill(dstTeamportal, "Documenti")
 
-                Dim custCB As OleDbCommandBuilder = New OleDbCommandBuilder(addapter)
+                Dim custCB As OleDbCommandBuilder = New OleDbCommandBuilder(adapter)
 
             End If
             If dstTeamportal.Tables("Documenti").Rows.Count = 0 Then
@@ -1179,9 +1179,9 @@ Public Class frmMain
                 szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Anagrafica ON R_ProprietariDocumenti.R_IdOwner = Anagrafica.ID_Ana WHERE R_idDoc= " & idDoc & " AND IsUtente='False' "
             End If
 
-            Dim addapterQ1 As New SqlDataAdapter(szSQL, cnGlobalSQL)
+            Dim adapterQ1 As New SqlDataAdapter(szSQL, cnGlobalSQL)
 
-            addapterQ1.Fill(listaSentenze, "GRUPPO_ANAG")
+            adapterQ1.Fill(listaSentenze, "GRUPPO_ANAG")
         Else
 
             If bUtenti = True Then
@@ -1189,8 +1189,8 @@ Public Class frmMain
             Else
                 szSQL = "SELECT * FROM R_ProprietariDocumenti INNER JOIN Anagrafica ON R_ProprietariDocumenti.R_IdOwner = Anagrafica.ID_Ana WHERE R_idDoc= " & idDoc & " AND IsUtente=False "
             End If
-            Dim addapter As New OleDbDataAdapter(szSQL, cnGlobal)
-            addapter.Fill(listaSentenze, "GRUPPO_ANAG")
+            Dim adapter As New OleDbDataAdapter(szSQL, cnGlobal)
+            adapter.Fill(listaSentenze, "GRUPPO_ANAG")
 
         End If
 
@@ -1285,11 +1285,11 @@ Public Class frmMain
             If EDITION = 1 Then
 
 
-                Dim addapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
-                addapter.Fill(dstTeamportal, "CategorieDocumenti")
+                Dim adapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
+                adapter.Fill(dstTeamportal, "CategorieDocumenti")
             Else
-                Dim Iadapter As New OleDbDataAdapter(szSQL, cnGlobal)
-                Iadapter.Fill(dstTeamportal, "CategorieDocumenti")
+                Dim adapter As New OleDbDataAdapter(szSQL, cnGlobal)
+                adapter.Fill(dstTeamportal, "CategorieDocumenti")
             End If
             ' Needs at least two category rows. With fewer, the method returns without copying
             ' templates or starting the exporter.
@@ -1564,9 +1564,9 @@ Public Class frmMain
             dstTeamportal = New DataSet()
             Dim szSQL As String = "SELECT * FROM Pratica INNER JOIN Utenti ON Pratica.ID_Contab = Utenti.ID_Utente INNER JOIN Anagrafica ON " & _
                 "Pratica.ID_Cliente = Anagrafica.ID_Ana  WHERE Pratica.ExportToWeb= 'True'"
-            Dim addapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
-            Dim dacommand As New SqlCommandBuilder(addapter)
-            addapter.Fill(dstTeamportal, "Fascicoli")
+            Dim adapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
+            Dim dacommand As New SqlCommandBuilder(adapter)
+            adapter.Fill(dstTeamportal, "Fascicoli")
 
             Dim xmlNode As XmlNode
             If dstTeamportal.Tables("Fascicoli").Rows.Count = 0 Then
@@ -1667,9 +1667,9 @@ Public Class frmMain
             Dim dstTeamportal As DataSet
             dstTeamportal = New DataSet()
             Dim szSQL As String = "SELECT * FROM Pratica INNER JOIN Anagrafica ON Pratica.ID_Controparte = Anagrafica.ID_Ana INNER JOIN Utenti ON Pratica.ID_Contab = Utenti.ID_Utente WHERE id_pra =" & idPra
-            Dim addapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
-            Dim dacommand As New SqlCommandBuilder(addapter)
-            addapter.Fill(dstTeamportal, "Fascicolodati")
+            Dim adapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
+            Dim dacommand As New SqlCommandBuilder(adapter)
+            adapter.Fill(dstTeamportal, "Fascicolodati")
 
             Dim xmlNode As XmlNode
             For Each rowFascicolodati As DataRow In dstTeamportal.Tables("Fascicolodati").Rows
@@ -1786,9 +1786,9 @@ Public Class frmMain
             dstTeamportal = New DataSet()
 
             Dim szSQL As String = "SELECT * FROM Pratica  INNER JOIN Anagrafica ON Pratica.ID_Cliente = Anagrafica.ID_Ana  WHERE id_pra= " & R_IdPra
-            Dim addapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
-            Dim dacommand As New SqlCommandBuilder(addapter)
-            addapter.Fill(dstTeamportal, "FascicoloRiferimento")
+            Dim adapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
+            Dim dacommand As New SqlCommandBuilder(adapter)
+            adapter.Fill(dstTeamportal, "FascicoloRiferimento")
 
             Dim xmlNode As XmlNode
 
@@ -1878,9 +1878,9 @@ Public Class frmMain
 
                 szSQL = "SELECT * FROM Utenti INNER JOIN Pratica ON Utenti.ID_Utente = Pratica.ID_referente WHERE id_pra= " & idPra & " AND(Pratica.ExportToWeb=1)"
 
-                Dim addapterQ1 As New SqlDataAdapter(szSQL, cnGlobalSQL)
+                Dim adapterQ1 As New SqlDataAdapter(szSQL, cnGlobalSQL)
 
-                addapterQ1.Fill(listaSentenze, "riferimenti")
+                adapterQ1.Fill(listaSentenze, "riferimenti")
                 Dim xmlNode As XmlNode
                 Dim xmlNodeParent As XmlNode
 
@@ -1911,8 +1911,8 @@ Public Class frmMain
                 listaSentenze.Clear()
                 szSQL = "SELECT * FROM Utenti INNER JOIN Pratica ON Utenti.ID_Utente = Pratica.ID_Contab WHERE id_pra= " & idPra & " AND(Pratica.ExportToWeb=1)"
 
-                addapterQ1 = New SqlDataAdapter(szSQL, cnGlobalSQL)
-                addapterQ1.Fill(listaSentenze, "riferimenti")
+                adapterQ1 = New SqlDataAdapter(szSQL, cnGlobalSQL)
+                adapterQ1.Fill(listaSentenze, "riferimenti")
 
                 For Each rowRif As DataRow In listaSentenze.Tables("riferimenti").Rows
 
@@ -1944,8 +1944,8 @@ Public Class frmMain
 
                 listaSentenze.Clear()
                 szSQL = "SELECT * FROM R_PraQualifiche INNER JOIN Anagrafica ON R_PraQualifiche.IdAna = Anagrafica.ID_Ana INNER JOIN TabQualifiche ON R_PraQualifiche.IdQual = TabQualifiche.ID WHERE idpra= " & idPra
-                addapterQ1 = New SqlDataAdapter(szSQL, cnGlobalSQL)
-                addapterQ1.Fill(listaSentenze, "riferimenti")
+                adapterQ1 = New SqlDataAdapter(szSQL, cnGlobalSQL)
+                adapterQ1.Fill(listaSentenze, "riferimenti")
 
                 For Each rowRif As DataRow In listaSentenze.Tables("riferimenti").Rows
 
@@ -2125,9 +2125,9 @@ Public Class frmMain
 
                 szSQL = "SELECT * FROM Scadenze INNER JOIN Utenti ON Scadenze.idresponsabile=Utenti.ID_Utente  WHERE Codice_pra= " & idPra
 
-                Dim addapterQ1 As New SqlDataAdapter(szSQL, cnGlobalSQL)
+                Dim adapterQ1 As New SqlDataAdapter(szSQL, cnGlobalSQL)
 
-                addapterQ1.Fill(listaSentenze, "dettagli")
+                adapterQ1.Fill(listaSentenze, "dettagli")
 
                 Dim dataInUs As Date
                 dataInUs = Now()
@@ -2245,9 +2245,9 @@ Public Class frmMain
             dstTeamportal = New DataSet()
 
             Dim szSQL As String = "SELECT * FROM Pratica  INNER JOIN Anagrafica ON Pratica.ID_Cliente = Anagrafica.ID_Ana  WHERE id_pra= " & R_IdPra
-            Dim addapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
-            Dim dacommand As New SqlCommandBuilder(addapter)
-            addapter.Fill(dstTeamportal, "FascicoloDettagli")
+            Dim adapter As New SqlDataAdapter(szSQL, cnGlobalSQL)
+            Dim dacommand As New SqlCommandBuilder(adapter)
+            adapter.Fill(dstTeamportal, "FascicoloDettagli")
 
             Dim xmlNode As XmlNode
 
