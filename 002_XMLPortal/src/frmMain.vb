@@ -1347,30 +1347,30 @@ Public Class frmMain
         End If
         ' Declared as Object so one late-bound loop can read either a SqlDataReader or an
         ' OleDbDataReader. Read, the item lookups and Close are resolved at run time.
-        Dim rowAnagrafiche As Object
+        Dim rdsUtenti As Object
 
         If EDITION = 1 Then
             ' This reader stays open for the whole loop below. On SQL Server every other statement
             ' in the loop body must therefore run on its own SqlConnection.
             Dim custCMD As New SqlCommand("SELECT * FROM Utenti WHERE IsStudio=@IsStudio", cnGlobalSQL)
             custCMD.Parameters.AddWithValue("@IsStudio", True)
-            rowAnagrafiche = custCMD.ExecuteReader()
+            rdsUtenti = custCMD.ExecuteReader()
         Else
             Dim custCMD As New OleDbCommand("SELECT * FROM Utenti WHERE IsStudio=@IsStudio", cnGlobal)
             ' OleDb binds parameters by position, not by name. With the single parameter here the
             ' "@IsStudio" name has no effect, but any parameter added later must follow
             ' placeholder order.
             custCMD.Parameters.AddWithValue("@IsStudio", True)
-            rowAnagrafiche = custCMD.ExecuteReader()
+            rdsUtenti = custCMD.ExecuteReader()
         End If
 
-        Do While rowAnagrafiche.Read
+        Do While rdsUtenti.Read
             Dim cllUtenti As New Collection
             Dim szID_Prop, cf, piva, szNOMEFILE, szNOMEFILEGUIDA As String
             cllUtenti.Clear()
-            cllUtenti.Add(rowAnagrafiche("Id_Utente"), "Id_Utente")
-            cllUtenti.Add(rowAnagrafiche("CF"), "CF")
-            cllUtenti.Add(rowAnagrafiche("Piva"), "Piva")
+            cllUtenti.Add(rdsUtenti("Id_Utente"), "Id_Utente")
+            cllUtenti.Add(rdsUtenti("CF"), "CF")
+            cllUtenti.Add(rdsUtenti("Piva"), "Piva")
             szNOMEFILEGUIDA = ""
 
             ' The guide is written before the data file. An owner with nothing to export still
@@ -1449,7 +1449,7 @@ Public Class frmMain
             PulisciDirettorioElaborati("ANAG\")
 
         Loop
-        rowAnagrafiche.Close()
+        rdsUtenti.Close()
     End Sub
 
     Private Sub cmdSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSettings.Click
