@@ -58,7 +58,7 @@ Public Class frmMain
             End If
         Catch ex As Exception
             bConnessione = False
-            MessageBox.Show("Errore durante l'impostazione della connessione del database" & ControlChars.NewLine & "Messaggio eccezione : " & ex.Message.ToString, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("Errore durante l'impostazione della connessione del database" & ControlChars.NewLine & "Messaggio eccezione : " & ex.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
 
         Return bConnessione
@@ -86,10 +86,10 @@ Public Class frmMain
 
             Catch ex As Exception
                 If EDITION = 1 Then
-                    MessageBox.Show("Errore durante l'apertura della connessione al database" & ControlChars.NewLine & "Messaggio eccezione : " & ex.Message.ToString + ControlChars.NewLine + ControlChars.NewLine + "ConnectionString : " + cnGlobalSQL.ConnectionString, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    MessageBox.Show("Errore durante l'apertura della connessione al database" & ControlChars.NewLine & "Messaggio eccezione : " & ex.Message + ControlChars.NewLine + ControlChars.NewLine + "ConnectionString : " + cnGlobalSQL.ConnectionString, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     bConnessione = False
                 Else
-                    MessageBox.Show("Errore durante l'apertura della connessione al database" & ControlChars.NewLine & "Messaggio eccezione : " & ex.Message.ToString + ControlChars.NewLine + ControlChars.NewLine + "ConnectionString : " + cnGlobal.ConnectionString, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    MessageBox.Show("Errore durante l'apertura della connessione al database" & ControlChars.NewLine & "Messaggio eccezione : " & ex.Message + ControlChars.NewLine + ControlChars.NewLine + "ConnectionString : " + cnGlobal.ConnectionString, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     bConnessione = False
                 End If
 
@@ -145,12 +145,10 @@ Public Class frmMain
 
             CreaCollezioneA2DB(cllNodi)
 
-            Dim dataInUS As Date
-            dataInUS = Now()
             ' Now.ToString follows the current culture, and names built from it are unique only to
             ' the second. A second export with the same prefix in the same second reuses the name
             ' and overwrites the file.
-            szNomeFile = dataInUS.ToString()
+            szNomeFile = Now.ToString()
             PulisciNomeFileXML(szNomeFile)
             szNomeFile = "A2DB_" & szNomeFile & ".xml"
 
@@ -1267,15 +1265,15 @@ Public Class frmMain
         operazione_Doc = cmbTipoCaricaDoc.SelectedItem
     End Sub
     Private Sub Crea_XML_SD_Categorie()
-        Dim szCategoria As String
-        szCategoria = ""
+        Dim szFileDati As String
+        szFileDati = ""
         Try
 
             Dim xmlDOC As New XmlDocument
             Dim XmlNodeDati As XmlNode
             Dim xmlNode As XmlNode
-            szCategoria = Now.ToString()
-            PulisciNomeFileXML(szCategoria)
+            szFileDati = Now.ToString()
+            PulisciNomeFileXML(szFileDati)
             Dim rowCategoria As DataRow
             Dim dstTeamportal As DataSet
             Dim szSQL As String
@@ -1296,9 +1294,9 @@ Public Class frmMain
             If dstTeamportal.Tables("CategorieDocumenti").Rows.Count > 1 Then
                 My.Computer.FileSystem.CopyFile(szPathElaborazioni + "SD_Guida_TipiDoc.xml", szPathElaborazioni & "SD\SD_Guida_TipiDoc.xml", _
                  Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
-                szCategoria = szPathElaborazioni & "SD\SD_TipiDOC_" & szCategoria & ".xml"
-                FileCopy(szPathElaborazioni + "SD_TipiDoc.xml", szCategoria)
-                xmlDOC.Load(szCategoria)
+                szFileDati = szPathElaborazioni & "SD\SD_TipiDOC_" & szFileDati & ".xml"
+                FileCopy(szPathElaborazioni + "SD_TipiDoc.xml", szFileDati)
+                xmlDOC.Load(szFileDati)
                 XmlNodeDati = xmlDOC.SelectSingleNode("//EXPORT2TP/DATI")
                 For Each rowCategoria In dstTeamportal.Tables("CategorieDocumenti").Rows
                     xmlNode = xmlDOC.CreateNode(XmlNodeType.Element, "", "tipo_doc", "")
@@ -1311,18 +1309,18 @@ Public Class frmMain
                 Exit Sub
             End If
 
-            xmlDOC.Save(szCategoria)
+            xmlDOC.Save(szFileDati)
             CaricaSettings()
             PulisciLog()
-            EsportaVersoTP(szExe, szHttp, szCategoria, szPathElaborazioni + "SD\SD_Guida_TipiDoc.xml", szPathElaborazioni + "export2tp.log", szPathElaborazioni + "export2tp.err", "", "", False)
+            EsportaVersoTP(szExe, szHttp, szFileDati, szPathElaborazioni + "SD\SD_Guida_TipiDoc.xml", szPathElaborazioni + "export2tp.log", szPathElaborazioni + "export2tp.err", "", "", False)
             ' err.txt is not read here, so this message appears whatever exit code the exporter
             ' returned.
             MessageBox.Show("Esportazione Categorie effettuata", "Esportazione Teamportal", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         Catch ex As Exception
             MsgBox(ex.Message)
-            If System.IO.File.Exists(szCategoria) = True Then
-                System.IO.File.Delete(szCategoria)
+            If System.IO.File.Exists(szFileDati) = True Then
+                System.IO.File.Delete(szFileDati)
             End If
 
         End Try
@@ -1724,11 +1722,11 @@ Public Class frmMain
                 ' Format turns "/" into the current culture's date separator, with a two-digit day
                 ' and month and a four-digit year. datainizio must not be null, because re_anno
                 ' below also reads it through CDate.
-                xmlNode.InnerText = Format(rowFascicolodati.Item("datainizio"), "dd/MM/yyyy").ToString
+                xmlNode.InnerText = Format(rowFascicolodati.Item("datainizio"), "dd/MM/yyyy")
 
                 If rowFascicolodati.Item("datachiusura") Is DBNull.Value = False Then
                     xmlNode = xmlDOC.SelectSingleNode("//EXPORT2TP/fascicolo/re_data_fine_legale")
-                    xmlNode.InnerText = Format(rowFascicolodati.Item("datachiusura"), "dd/MM/yyyy").ToString
+                    xmlNode.InnerText = Format(rowFascicolodati.Item("datachiusura"), "dd/MM/yyyy")
                 End If
 
                 xmlNode = xmlDOC.SelectSingleNode("//EXPORT2TP/fascicolo/re_stato_fascicolo")
@@ -1739,7 +1737,7 @@ Public Class frmMain
 
                 If rowFascicolodati.Item("data_proxudienza") Is DBNull.Value = False Then
                     xmlNode = xmlDOC.SelectSingleNode("//EXPORT2TP/fascicolo/re_data_prossima_udienza")
-                    xmlNode.InnerText = Format(rowFascicolodati.Item("data_proxudienza"), "dd/MM/yyyy").ToString
+                    xmlNode.InnerText = Format(rowFascicolodati.Item("data_proxudienza"), "dd/MM/yyyy")
                 End If
 
                 xmlNode = xmlDOC.SelectSingleNode("//EXPORT2TP/fascicolo/re_anno")
@@ -1864,9 +1862,7 @@ Public Class frmMain
             szPathfileXMLGUIDA = crea_XML_GUIDA_RIFERIMENTI(idPra)
             If szPathfileXMLGUIDA <> "" Then
 
-                Dim dataInUs As Date
-                dataInUs = Now()
-                szNomeFileRIF = dataInUs.ToString() & "_" & Path.GetFileName(idPra)
+                szNomeFileRIF = Now.ToString() & "_" & Path.GetFileName(idPra)
                 PulisciNomeFileXML(szNomeFileRIF)
 
                 szNomeFileRIF = szPathElaborazioni & "FASCICOLI\RIF_" & szNomeFileRIF & ".xml"
@@ -2129,9 +2125,7 @@ Public Class frmMain
 
                 adapterQ1.Fill(listaSentenze, "dettagli")
 
-                Dim dataInUs As Date
-                dataInUs = Now()
-                szNomeFileRIF = dataInUs.ToString() & "_" & Path.GetFileName(idPra)
+                szNomeFileRIF = Now.ToString() & "_" & Path.GetFileName(idPra)
                 PulisciNomeFileXML(szNomeFileRIF)
 
                 szNomeFileRIF = szPathElaborazioni & "FASCICOLI\DET_" & szNomeFileRIF & ".xml"
