@@ -58,14 +58,14 @@ Public Class MelmelorAccess
     End Sub
     Private Sub ImpostaConnessione()
         Try
-            Dim strServer As String, strPassword As String
+            Dim strServer As String, strSecurity As String
             If shEdition = 1 Then
                 strServer = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "Server", Nothing)
-                strPassword = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "Security", Nothing)
+                strSecurity = My.Computer.Registry.GetValue(strRegLegalSystem & "\Startup", "Security", Nothing)
                 ' The Security value is appended right after the catalog name with no separator,
                 ' so it has to start with ";" to be read as further keywords.
                 mySqlConnection.ConnectionString = strServer & _
-                    ";Initial Catalog=Forum32" & strPassword
+                    ";Initial Catalog=Forum32" & strSecurity
 
                 strConnectionString = mySqlConnection.ConnectionString
             Else
@@ -179,10 +179,10 @@ Public Class MelmelorAccess
                 mSQLCmd.Dispose()
                 mSQLCmd = Nothing
             Else
-                Dim mTMPCmd As New OleDb.OleDbCommand(strOleDbCommand, myOleDbConnection)
-                mTMPCmd.ExecuteNonQuery()
-                mTMPCmd.Dispose()
-                mTMPCmd = Nothing
+                Dim mOleDbCmd As New OleDb.OleDbCommand(strOleDbCommand, myOleDbConnection)
+                mOleDbCmd.ExecuteNonQuery()
+                mOleDbCmd.Dispose()
+                mOleDbCmd = Nothing
             End If
             ExecuteNonQuery = True
         Catch ex As Exception
