@@ -14,16 +14,16 @@ Public Class dgNuovaCategoria
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         mMain.strNewCategory = txtCategoria.Text.Trim
-        Dim odbc_connection As New SqlConnection With {.ConnectionString = myMelmelorAccess.ConnectionString}
-        Dim com As New SqlCommand("INSERT INTO CategorieDocumenti (CATEGORIADOC) VALUES (@CATEGORIADOC)", odbc_connection)
+        Dim myConnection As New SqlConnection With {.ConnectionString = myMelmelorAccess.ConnectionString}
+        Dim com As New SqlCommand("INSERT INTO CategorieDocumenti (CATEGORIADOC) VALUES (@CATEGORIADOC)", myConnection)
         Try
             com.Parameters.AddWithValue("CATEGORIADOC", mMain.strNewCategory)
-            odbc_connection.Open()
+            myConnection.Open()
             com.ExecuteNonQuery()
         Catch ex As Exception
             MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Routine : OK_Button_Click", "Si è verificato un errore", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
-            If odbc_connection.State = ConnectionState.Open Then odbc_connection.Close()
+            If myConnection.State = ConnectionState.Open Then myConnection.Close()
         End Try
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()

@@ -266,7 +266,7 @@ Module mMain
                                      Optional ByVal IsCartellaFascicolo As Boolean = False, _
                                      Optional ByVal strNomeCartellaPratica As String = Nothing)
 
-        Dim odbc_connection As New SqlConnection With {.ConnectionString = myMelmelorAccess.ConnectionString}
+        Dim myConnection As New SqlConnection With {.ConnectionString = myMelmelorAccess.ConnectionString}
         Dim com As New SqlCommand()
 
         Try
@@ -299,16 +299,16 @@ Module mMain
             com.Parameters.AddWithValue("DataCreazione", Now.ToShortDateString)
             com.Parameters.AddWithValue("IsCartellaFascicolo", IIf(IsCartellaFascicolo, 1, 0))
 
-            com.Connection = odbc_connection
-            If odbc_connection.State = ConnectionState.Closed Then _
-                odbc_connection.Open()
+            com.Connection = myConnection
+            If myConnection.State = ConnectionState.Closed Then _
+                myConnection.Open()
 
             com.ExecuteNonQuery()
 
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message & vbCrLf & vbCrLf & "Routine : InserisciLink", "Si è verificato un errore", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Exclamation)
         Finally
-            If odbc_connection.State = ConnectionState.Open Then odbc_connection.Close()
+            If myConnection.State = ConnectionState.Open Then myConnection.Close()
         End Try
 
     End Sub
