@@ -118,8 +118,7 @@ Public Class frmMain
 
     Private Function IsValidPath(ByVal strPath As String) As Boolean
         Try
-            Dim myFileInfo As IO.FileInfo
-            myFileInfo = My.Computer.FileSystem.GetFileInfo(strPath)
+            My.Computer.FileSystem.GetFileInfo(strPath)
 
             Return True
 
@@ -447,8 +446,7 @@ Public Class frmMain
     End Sub
 
     Private Function GetCampo(ByVal myObject As Object) As String
-        Dim strCampo As String = IIf(myObject.ToString = "NULLO", Nothing, myObject.ToString)
-        Return strCampo
+        Return IIf(myObject.ToString = "NULLO", Nothing, myObject.ToString)
     End Function
 
     Private Sub CaricaCategorie()

@@ -42,25 +42,20 @@ Module mMain
 
 #Region "Funzioni"
     Function TYPED_ORA(ByVal szElement As Object) As String
-        Dim newStr As String
 
         ' Style 120 reads yyyy-mm-dd hh:mi:ss. The ":" in the format pattern becomes the culture's
         ' time separator, which is why dots are turned back into colons.
-        newStr = "CONVERT (DATETIME,'" & Format(CDate(szElement), "yyyy-MM-dd HH:mm:ss").Replace(".", ":") & "', 120) "
+        TYPED_ORA = "CONVERT (DATETIME,'" & Format(CDate(szElement), "yyyy-MM-dd HH:mm:ss").Replace(".", ":") & "', 120) "
 
-
-        TYPED_ORA = newStr
 
     End Function
 
     Function TYPED(ByVal szElement As Object) As String
-        Dim newStr As String
 
         ' Style 105 reads day-month-year with dashes, so the text must already be in that form; it
         ' is inserted as is.
-        newStr = "CONVERT (SMALLDATETIME,'" & CStr(szElement) & "', 105) "
+        TYPED = "CONVERT (SMALLDATETIME,'" & CStr(szElement) & "', 105) "
 
-        TYPED = newStr
     End Function
     ''' <summary>
     ''' Doubles every apostrophe and wraps the result in quotes to form a SQL literal. For example,
