@@ -36,11 +36,11 @@ Public Class frmMain
 
 		Try
 
-			Dim strAllaboratura As String = Chr(34) & CStr(Chr(160)) & Chr(34)
-			Dim strAllaboraturaArray(0) As Char
+			Dim strSeparator As String = Chr(34) & Chr(160) & Chr(34)
+			Dim strSeparatorArray(0) As Char
 
-			strAllaboraturaArray(0) = strAllaboratura
-			Dim arrCommandLine() As String = Environment.CommandLine.ToString.Split(strAllaboraturaArray)
+			strSeparatorArray(0) = strSeparator
+			Dim arrCommandLine() As String = Environment.CommandLine.ToString.Split(strSeparatorArray)
 
 			Dim strExePath As String = My.Application.Info.DirectoryPath & "\" & My.Application.Info.AssemblyName & ".exe"
 			Dim strFullPath As String
