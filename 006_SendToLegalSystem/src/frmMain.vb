@@ -40,7 +40,7 @@ Public Class frmMain
 			Dim strSeparatorArray(0) As Char
 
 			strSeparatorArray(0) = strSeparator
-			Dim arrCommandLine() As String = Environment.CommandLine.ToString.Split(strSeparatorArray)
+			Dim arrCommandLine() As String = Environment.CommandLine.Split(strSeparatorArray)
 
 			Dim strExePath As String = My.Application.Info.DirectoryPath & "\" & My.Application.Info.AssemblyName & ".exe"
 			Dim strFullPath As String
@@ -606,7 +606,7 @@ Public Class frmMain
 				strCommand &= " Codice_Pra = " & lIdPra & ","
 				strCommand &= " Titolo = " & Dopap(currentRow.Cells("colName").Value.ToString) & ","
 				strCommand &= " Posizione = " & Dopap(currentRow.Cells("colPath").Value.ToString) & ","
-				strCommand &= " DataCreazione = #" & Format(Now(), "MM/dd/yyyy").ToString & "#,"
+				strCommand &= " DataCreazione = #" & Format(Now(), "MM/dd/yyyy") & "#,"
 				strCommand &= " IsMasterizzato = 0,"
 				strCommand &= " IsCartella = " & IIf(currentRow.Cells("colType").Value.ToString = "Cartella", True, False) & ","
 				If currentRow.Cells("colCategories").Value = Nothing Then
@@ -625,7 +625,7 @@ Public Class frmMain
 				strCommand &= " Codice_Pra = " & lIdPra & ","
 				strCommand &= " Titolo = " & Dopap(currentRow.Cells("colName").Value.ToString) & ","
 				strCommand &= " Posizione = " & Dopap(currentRow.Cells("colPath").Value.ToString) & ","
-				strCommand &= " DataCreazione = " & Dopap(Format(Now(), "dd/MM/yyyy").ToString) & ","
+				strCommand &= " DataCreazione = " & Dopap(Format(Now(), "dd/MM/yyyy")) & ","
 				strCommand &= " IsMasterizzato = 0,"
 				strCommand &= " IsCartella = " & IIf(currentRow.Cells("colType").Value.ToString = "Cartella", Dopap("True"), Dopap("False")) & ","
 				If currentRow.Cells("colCategories").Value = Nothing Then
@@ -645,7 +645,7 @@ Public Class frmMain
 				strCommand &= lIdPra & ", "
 				strCommand &= Dopap(currentRow.Cells("colName").Value.ToString) & ", "
 				strCommand &= Dopap(currentRow.Cells("colPath").Value.ToString) & ", "
-				strCommand &= "#" & Format(Now(), "MM/dd/yyyy").ToString & "#, "
+				strCommand &= "#" & Format(Now(), "MM/dd/yyyy") & "#, "
 				strCommand &= False & ", "
 				strCommand &= IIf(currentRow.Cells("colType").Value.ToString = "Cartella", True, False) & ", "
 				If currentRow.Cells("colCategories").Value = Nothing Then
@@ -664,7 +664,7 @@ Public Class frmMain
 				strCommand &= lIdPra & ", "
 				strCommand &= Dopap(currentRow.Cells("colName").Value.ToString) & ", "
 				strCommand &= Dopap(currentRow.Cells("colPath").Value.ToString) & ", "
-				strCommand &= Dopap(Format(Now(), "dd/MM/yyyy").ToString) & ", "
+				strCommand &= Dopap(Format(Now(), "dd/MM/yyyy")) & ", "
 				strCommand &= Dopap("False") & ", "
 				strCommand &= IIf(currentRow.Cells("colType").Value.ToString = "Cartella", Dopap("True"), Dopap("False")) & ", "
 				If currentRow.Cells("colCategories").Value = Nothing Then
